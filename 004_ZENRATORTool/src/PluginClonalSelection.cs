@@ -1,0 +1,627 @@
+using System;
+using System.Collections.Generic;
+using System.Threading;
+using AI.Core;
+using System.Windows.Forms.DataVisualization.Charting;
+using System.IO;
+using System.Reflection;
+using ZENRATOR.Lib;
+using ZENRATOR.Tool.Properties;
+using TaskStatus = AI.Core.TaskStatus;
+
+namespace ZENRATOR.Tool
+{
+    public class PluginClonalSelection : ISOTool
+    {
+        string        m_Name			= "ClonalSelectionAlgorithm";
+        string        m_Caption			= TextString.ClonalSelectionAlgorithm;
+        string        m_Company		= "Example Institute";
+        string        m_Author			= "Example Author";
+        string        m_Version		= "0.12.06.001";
+        string        m_Category = "";
+        string        m_SubCategory = "";
+        string        m_AlgorithmName = "";
+
+        object        m_Tag				= null;
+        AiHost        m_Host			= null;
+        TaskStatus    m_TaksStatus		= TaskStatus.Free;
+        AutoResetEvent m_ResetEvent = new AutoResetEvent(false);
+        ZENRATORTrackCancel m_TrackCancel = new ZENRATORTrackCancel();
+
+        frmClonalSelection m_PluginMainfrm        = null;
+        CSAlgorithmSettings m_Settings = null;
+        string m_PluginDir = "";
+        string m_ProblemPluginsDir = "";
+
+        Series m_MaxAffLine = null;
+        Series m_MinAffLine = null;
+        Series m_MeanAffLine = null;
+        Series m_StdDevAffLine = null;
+
+        AiAgorithmsHelper _CSAgorithmHelper = new AiAgorithmsHelper();
+
+        #region Public Memberss
+
+        public string Name
+        {
+            get { return TextString.AlgorithmName; }
+        }
+
+        public string Caption
+        {
+            get {return TextString.AlgorithmCaption; }
+        }
+
+        public string Identifier
+        {
+            get {return "AIS.ZENRATOR"; }
+        }
+
+        public string AlgorithmName
+        {
+            get { return this.m_AlgorithmName; }
+            set { this.m_AlgorithmName = value; }
+        }
+
+        public string Category
+        {
+            get { return this.m_Category; }
+        }
+
+        public string SubCategory
+        {
+            get { return this.m_SubCategory; }
+        }
+
+        public string Company
+        {
+            get { return m_Company; }
+        }
+
+        public string Author
+        {
+            get { return m_Author;}
+        }
+
+        public string Version
+        {
+            get { return m_Version; }
+        }
+
+        public string ProblemPluginsDir
+        {
+            get { return this.m_ProblemPluginsDir; }
+        }
+
+        public string Description
+        {
+            get
+            {
+                return TextString.AlgorithmDescription;
+            }
+        }
+
+        public object Tag
+        {
+            get { return this.m_Tag; }
+            set { this.m_Tag = value; }
+        }
+
+        public AiHost Host
+        {
+            get { return this.m_Host; }
+            set { this.m_Host = value; }
+        }
+
+        /// <summary>
+        /// Always returns a new, empty list.
+        /// </summary>
+        public List<AiStepInfo> AlgorithmSteps
+        {
+            get
+            {
+                List<AiStepInfo> olist = new List<AiStepInfo>();
+
+                return olist;
+            }
+        }
+
+        public System.Drawing.Image Icon
+        {
+            get
+            {
+                // If the icon resource cannot be loaded, null is returned instead of an exception
+                // being thrown.
+                try
+                {
+                    return Resources.ZENRATOR;
+                }
+                catch
+                {
+                    return null;
+                }
+            }
+        }
+
+        #endregion
+
+        #region Start/Stop A GA Optimization Algorithm
+        /// <summary>
+        /// Shows the settings dialog. If the user cancels, nothing runs and the method returns
+        /// true. On OK it clears the chart and map, writes the log header, and starts the
+        /// optimisation on a background thread. It returns before the run finishes.
+        /// </summary>
+        public bool StartISOTool(AiHost nHost)
+        {
+            try
+            {
+                this.m_Host = nHost;
+                // The host's cancel tracker is replaced by this plug-in's tracker, which is wired
+                // to the host progress bar. The worker thread later drives it.
+                nHost.TrackCancel = this.m_TrackCancel;
+                this.m_TrackCancel.Host = this.m_Host;
+                this.m_TrackCancel.Progressor = this.m_Host.ProgressBar;
+
+                m_Settings = new CSAlgorithmSettings();
+                m_PluginMainfrm = new frmClonalSelection();
+                m_PluginMainfrm.Settings = this.m_Settings;
+                m_PluginMainfrm.Host = this.m_Host;
+
+                //Show The GUI
+                System.Windows.Forms.DialogResult res = m_PluginMainfrm.ShowDialog();
+                if (res != System.Windows.Forms.DialogResult.OK)
+                {
+                    return true;
+                }
+
+                m_Host.GraphControl.Series.Clear();
+                m_MaxAffLine = null;
+                m_MeanAffLine = null;
+                m_MinAffLine = null;
+                m_StdDevAffLine = null;
+                m_Host.GraphControl.Update();
+
+                m_Host.MapControl.ClearLayers();
+
+
+                bool bIsGeneration = m_PluginMainfrm.ExecutedByGeneration;
+
+                //Write the output Log
+                System.Console.SetOut(m_Host.ConsoleLog);
+                ConsoleRichTextBoxWriter writer = (ConsoleRichTextBoxWriter)this.m_Host.ConsoleOutput;
+
+                writer.TextBox.AppendText("/********************************************** Output **********************************************/\n");
+                writer.TextBox.AppendText("/******************************************* " +
+                    System.DateTime.Now.ToLongTimeString() + " *******************************************/\n");
+
+                // The CSV-style header has one statistics group for affinity, followed by one
+                // group per objective. The per-generation rows written by Output follow this same
+                // column layout.
+                string sOut = "Generation,Affinity|Maximum ,Minimum,Mean,StdDev|";
+
+                for (int i = 0; i < this.m_Settings.SpatialOptimizationProblem.Objectives.Count; i++)
+                {
+                    sOut += ",";
+                    sOut += this.m_Settings.SpatialOptimizationProblem.Objectives[i].Caption;
+                    sOut += "|Maximum ,Minimum,Mean,StdDev|";
+                }
+
+                sOut += "\n";
+                writer.TextBox.AppendText(sOut);
+
+                //Set the Progress Bar
+                if (this.m_Host != null && this.m_Host.ProgressBar != null)
+                {
+                    this.m_Host.ProgressBar.Visible = true;
+                    this.m_Host.ProgressBar.MaxValue = 100;
+                    this.m_Host.ProgressBar.Value = 0;
+                }
+
+                try
+                {
+                    ParameterizedThreadStart pts = new ParameterizedThreadStart(StartTask);
+                    Thread pth = new Thread(pts);
+                    // The worker uses the application culture so that the times and numbers it
+                    // formats match the UI.
+                    pth.CurrentCulture = System.Windows.Forms.Application.CurrentCulture;
+                    pth.CurrentUICulture = System.Windows.Forms.Application.CurrentCulture;
+                    // The run mode is passed as a boxed bool and cast back in StartTask.
+                    pth.Start(bIsGeneration);
+                }
+                catch (Exception ex)
+                {
+                    System.Windows.Forms.MessageBox.Show(ex.Message);
+                }
+
+                return true;
+            }
+            catch (Exception ex)
+            {
+                System.Windows.Forms.MessageBox.Show(TextString.LoadToolErr + ex.Message);
+                return false;
+            }
+        }
+
+        /// <summary>
+        /// Disposes the settings dialog if it still exists. It is safe to call more than once,
+        /// because the field is nulled after disposal.
+        /// </summary>
+        public bool DestroyTool()
+        {
+            try
+            {
+                if (this.m_PluginMainfrm != null && this.m_PluginMainfrm.IsDisposed == false)
+                {
+                    this.m_PluginMainfrm.Dispose();
+                    this.m_PluginMainfrm = null;
+                }
+
+                return true;
+            }
+            catch (Exception ex)
+            {
+                System.Windows.Forms.MessageBox.Show(TextString.LoadToolErr + ex.Message);
+                return false;
+            }
+        }
+
+        /// <summary>
+        /// Resolves the plug-in directory from the executing assembly's location and ensures that
+        /// the Operators and Problems subfolders exist beneath it.
+        /// </summary>
+        public bool InitializeTool()
+        {
+            try
+            {
+                this.m_PluginDir = System.IO.Path.GetDirectoryName(Assembly.GetExecutingAssembly().Location);
+                this.m_ProblemPluginsDir = this.m_PluginDir;
+
+                if (!Directory.Exists(this.m_PluginDir + "\\Operators"))
+                {
+                    Directory.CreateDirectory(this.m_PluginDir + "\\Operators");
+                }
+
+                if (!Directory.Exists(this.m_PluginDir + "\\Problems"))
+                {
+                    Directory.CreateDirectory(this.m_PluginDir + "\\Problems");
+                }
+
+                return true;
+            }
+            catch (Exception ex)
+            {
+                System.Windows.Forms.MessageBox.Show(TextString.LoadToolErr + ex.Message);
+                return false;
+            }
+        }
+
+        /// <summary>
+        /// Thread body for one optimisation run. The steps go initialize, execute, write the
+        /// optimal result, refresh the map, then exit. If any step fails, Exit is still called
+        /// before the method returns early.
+        /// </summary>
+        private void StartTask(object nByGeneration)
+        {
+            try
+            {
+                System.Console.WriteLine(System.Windows.Forms.Application.CurrentCulture.DisplayName);
+                System.Console.WriteLine(System.Threading.Thread.CurrentThread.CurrentCulture.DisplayName);
+
+                // The status is reset to Free and the shared reset event is attached before the
+                // run starts, so that the tracker begins each run from a known state.
+                this.m_TaksStatus = TaskStatus.Free;
+                this.m_TrackCancel.TaskStatus = this.m_TaksStatus;
+                this.m_TrackCancel.ResetEvent = this.m_ResetEvent;
+
+                string sMessage = "";
+
+                CSApplication nApp = new CSApplication(this.m_Host);
+                bool bIsGeneration = false;
+
+                try
+                {
+                    // The argument comes from pth.Start(bIsGeneration). If the cast fails, the run
+                    // falls back to non-generation mode, which is Running.
+                    bIsGeneration = (bool)nByGeneration;
+                }
+                catch
+                {
+                }
+
+
+                // The run mode is handed to the cancel tracker as TaskStatus: Executing for
+                // per-generation execution, Running otherwise.
+                if (bIsGeneration == true)
+                {
+                    this.m_TrackCancel.TaskStatus = TaskStatus.Executing;
+                }
+                else
+                {
+                    this.m_TrackCancel.TaskStatus = TaskStatus.Running;
+                }
+
+
+                nApp.OnIterationCompleted +=
+                    nApp_OnIterationCompleted;
+
+                nApp.AlgorithmSettings = this.m_Settings;
+
+                String sOut = System.DateTime.Now.ToLongTimeString() + " " + TextString.Initializing + "...";
+                System.Console.WriteLine(sOut);
+
+                bool bInitialize = nApp.Initialize(ref sMessage);
+
+                if (!bInitialize)
+                {
+                    sOut = System.DateTime.Now.ToLongTimeString() + " " + TextString.InitializationFaild;
+                    System.Console.WriteLine(sOut);
+                    nApp.Exit(ref sMessage);
+                    return;
+                }
+
+                // This message is built but never written to the console.
+                sOut = System.DateTime.Now.ToLongTimeString() + " " + TextString.executing + "...";
+
+                DateTime startDate = DateTime.Now;
+                bool bSucess = nApp.Execute(ref sMessage);
+                DateTime endDate = DateTime.Now;
+
+                if (!bSucess)
+                {
+                    sOut = System.DateTime.Now.ToLongTimeString() + " " + TextString.executefaild + sMessage;
+                    System.Console.WriteLine(sOut);
+                    nApp.Exit(ref sMessage);
+                    return;
+                }
+
+                sOut = System.DateTime.Now.ToLongTimeString() + " " + TextString.executefinished + "...";
+                System.Console.WriteLine(sOut);
+
+                bool bWrite = nApp.WriteOptimalResult(ref sMessage);
+                if (!bWrite)
+                {
+                    nApp.Exit(ref sMessage);
+                    sOut = System.DateTime.Now.ToLongTimeString() + " " + TextString.writeresultfaild;
+                    System.Console.WriteLine(sOut);
+                    return;
+                }
+
+                nApp.RefreshMap();
+
+                nApp.Exit(ref sMessage);
+
+                // The status is set to Done and then to Free at the end, so a completed run leaves
+                // the tracker free for the next start.
+                this.m_TrackCancel.TaskStatus = TaskStatus.Done;
+
+                string sOut1 = System.DateTime.Now.ToLongTimeString() + " finished! " ;
+                System.Console.WriteLine(sOut1);
+
+                if (this.m_Host != null && this.m_Host.ProgressBar != null)
+                {
+                    this.m_Host.ProgressBar.Visible = false;
+                }
+
+                this.m_TrackCancel.TaskStatus = TaskStatus.Free;
+            }
+            catch
+            {
+                this.m_TaksStatus = TaskStatus.Free;
+            }
+        }
+
+        /// <summary>
+        /// Called once per generation on the worker thread. Any exception thrown while updating
+        /// progress, graph or log is swallowed so that it cannot abort the optimisation.
+        /// </summary>
+        void nApp_OnIterationCompleted(object serder, OnZENRATORIterationCompletedEventArgs e)
+        {
+            try
+            {
+                //Show the progress
+                if (this.m_Host != null && this.m_Host.ProgressBar != null)
+                {
+                    PerformStep(e);
+                }
+
+                ShowGraph(e);
+
+                //Output satatistics
+                Output(e);
+            }
+            catch
+            {
+            }
+        }
+
+        private delegate void PerformUIRfresh(OnZENRATORIterationCompletedEventArgs e);
+
+        private void PerformStep(OnZENRATORIterationCompletedEventArgs e)
+        {
+            // The progress event is raised on the worker thread started in StartISOTool. Each UI
+            // method marshals itself back onto the control's thread through Invoke, using the same
+            // delegate type, before it touches the control.
+            if (this.m_Host.ProgressBar.ProgressBar.InvokeRequired == true)
+            {
+                PerformUIRfresh p = new PerformUIRfresh(PerformStep);
+                // Invoke is synchronous, so the worker waits until the UI has applied this
+                // generation. Updates therefore stay in generation order.
+                this.m_Host.ProgressBar.ProgressBar.Invoke(p, new object[] { e });
+            }
+            else
+            {
+                // Integer arithmetic: multiplying before dividing keeps the percentage from
+                // truncating to zero, e.g. generation 7 of 20 gives 700 / 20 = 35. A MaxGeneration
+                // of zero throws here, and the exception is swallowed by the handler in
+                // nApp_OnIterationCompleted.
+                this.m_Host.ProgressBar.SetValue(e.CurGeneration * 100 / e.MaxGeneration);
+            }
+        }
+
+        private void ShowGraph(OnZENRATORIterationCompletedEventArgs e)
+        {
+            if (this.m_Host.GraphControl.InvokeRequired == true)
+            {
+                PerformUIRfresh p = new PerformUIRfresh(ShowGraph);
+                this.m_Host.GraphControl.Invoke(p, new object[] { e });
+            }
+            else
+            {
+                DataPoint graphPointMaxAff = new DataPoint(e.CurGeneration, e.AffinityStatistics.Maximum);
+                DataPoint graphPointMinAff = new DataPoint(e.CurGeneration, e.AffinityStatistics.Minimum);
+                DataPoint graphPointMeanAff = new DataPoint(e.CurGeneration, e.AffinityStatistics.Mean);
+                DataPoint graphPointStdDevAff = new DataPoint(e.CurGeneration, e.AffinityStatistics.StandardDeviation);
+
+                // A null series is the signal to create it. StartISOTool resets all four series
+                // fields to null after clearing the chart, so each run builds fresh Max, Min and
+                // Mean lines.
+                if (m_MaxAffLine == null)
+                {
+                    this.m_Host.GraphControl.ChartAreas[0].AxisX.Title = "Generation";
+                    this.m_Host.GraphControl.ChartAreas[0].AxisY.Title = "Affinity";
+                    // This assumes the host chart already has at least one title. Otherwise the
+                    // indexer throws and this generation's graph update is lost silently.
+                    this.m_Host.GraphControl.Titles[0].Text = "Convergence";
+
+                    int r = this._CSAgorithmHelper.NextRandomNumber(0, 256);
+                    int g = this._CSAgorithmHelper.NextRandomNumber(0, 256);
+                    // Colour channels are derived so that r + g + b lands near 400, clamped into
+                    // 0..255. For example r = 200 and g = 250 give b = 0 (their sum exceeds 400),
+                    // while r = 50 and g = 60 give 290, clamped to 255.
+                    int b = 400 - r - g;
+                    if (r + g > 400)
+                    {
+                        b = 0;
+                    }
+
+                    if (b > 255)
+                    {
+                        b = 255;
+                    }
+
+                    // The computed colour is not assigned to the series, so the chart's own
+                    // palette decides the line colour.
+                    System.Drawing.Color bcolr = System.Drawing.Color.FromArgb(r, g, b);
+
+                    m_MaxAffLine = this.m_Host.GraphControl.Series.Add("Max");
+                    // The series is bound to a chart area named "Run Graph", and the host chart
+                    // must already contain an area with that name. Axis titles are set on
+                    // ChartAreas[0], so the two are assumed to be the same area.
+                    m_MaxAffLine.ChartArea = "Run Graph";
+                    m_MaxAffLine.BorderWidth = 2;
+                    m_MaxAffLine.Points.Add(graphPointMaxAff);
+                    m_MaxAffLine.ChartType = SeriesChartType.Spline;
+                }
+                else
+                {
+                    m_MaxAffLine.Points.Add(graphPointMaxAff);
+                }
+
+                if (this.m_MinAffLine == null)
+                {
+                    int r = this._CSAgorithmHelper.NextRandomNumber(0, 256);
+                    int g = this._CSAgorithmHelper.NextRandomNumber(0, 256);
+                    int b = 400 - r - g;
+                    if (r + g > 400)
+                    {
+                        b = 0;
+                    }
+
+                    if (b > 255)
+                    {
+                        b = 255;
+                    }
+
+                    System.Drawing.Color bcolr = System.Drawing.Color.FromArgb(r, g, b);
+
+                    this.m_MinAffLine = this.m_Host.GraphControl.Series.Add("Min");
+                    this.m_MinAffLine.ChartArea = "Run Graph";
+                    this.m_MinAffLine.BorderWidth = 2;
+                    this.m_MinAffLine.Points.Add(graphPointMinAff);
+                    this.m_MinAffLine.ChartType = SeriesChartType.Spline;
+                }
+                else
+                {
+                    this.m_MinAffLine.Points.Add(graphPointMinAff);
+                }
+
+                if (this.m_MeanAffLine == null)
+                {
+                    int r = this._CSAgorithmHelper.NextRandomNumber(0, 256);
+                    int g = this._CSAgorithmHelper.NextRandomNumber(0, 256);
+                    int b = 400 - r - g;
+                    if (r + g > 400)
+                    {
+                        b = 0;
+                    }
+
+                    if (b > 255)
+                    {
+                        b = 255;
+                    }
+
+                    System.Drawing.Color bcolr = System.Drawing.Color.FromArgb(r, g, b);
+
+                    this.m_MeanAffLine = this.m_Host.GraphControl.Series.Add("Mean");
+                    this.m_MeanAffLine.ChartArea = "Run Graph";
+                    this.m_MeanAffLine.BorderWidth = 2;
+                    this.m_MeanAffLine.Points.Add(graphPointMeanAff);
+                    this.m_MeanAffLine.ChartType = SeriesChartType.Spline;
+                }
+                else
+                {
+                    this.m_MeanAffLine.Points.Add(graphPointMeanAff);
+                }
+
+                this.m_Host.GraphControl.Update();
+            }
+        }
+
+        private void Output(OnZENRATORIterationCompletedEventArgs e)
+        {
+            try
+            {
+                ConsoleRichTextBoxWriter writer = (ConsoleRichTextBoxWriter)this.m_Host.ConsoleOutput;
+
+                if (writer.TextBox.InvokeRequired == true)
+                {
+                    PerformUIRfresh p = new PerformUIRfresh(Output);
+                    writer.TextBox.Invoke(p, new object[] { e });
+                }
+                else
+                {
+                    string sMes = e.CurGeneration.ToString()
+                        + " | " + e.AffinityStatistics.Maximum.ToString("0.000000") + "," + e.AffinityStatistics.Minimum.ToString("0.000000") + ","
+                        + e.AffinityStatistics.Mean.ToString("0.000000") + "," + e.AffinityStatistics.StandardDeviation.ToString("0.000000");
+
+                    // When objective statistics are present, one "max,min,mean,stddev|" block is
+                    // written per objective, in the same order as the header built in
+                    // StartISOTool. ObjectiveValueStatistics must hold at least Objectives.Count
+                    // entries.
+                    if (e.CountObjectiveValues == true)
+                    {
+                        sMes += "|";
+
+                        for (int i = 0; i < this.m_Settings.SpatialOptimizationProblem.Objectives.Count; i++)
+                        {
+                            sMes += e.ObjectiveValueStatistics[i].Maximum.ToString("0.000000");
+                            sMes += "," + e.ObjectiveValueStatistics[i].Minimum.ToString("0.000000");
+                            sMes += "," + e.ObjectiveValueStatistics[i].Mean.ToString("0.000000");
+                            sMes += "," + e.ObjectiveValueStatistics[i].StandardDeviation.ToString("0.000000") + "|";
+                        }
+
+
+                    }
+
+
+                    writer.TextBox.AppendText(sMes);
+                    writer.TextBox.AppendText("\n");
+                }
+            }
+            catch
+            {
+            }
+        }
+        #endregion
+    }
+}
