@@ -161,8 +161,8 @@ namespace ZENRATOR.Operator
             CloneFactorParameter.Description = TextString.CloneFactorDes;
             CloneFactorParameter.Name = CloneFactor_Name;
             CloneFactorParameter.Value = CloneFactor;
-            CloneFactorParameter.Type = ParameterType.AI_DOUBLE;
-            CloneFactorParameter.DomainType = enumParasDomain.Range;
+            CloneFactorParameter.Type = ParameterType.enumDouble;
+            CloneFactorParameter.DomainType = enumParasDomain.enumDomainExtent;
             // The range domain lists the minimum first and then the maximum, as strings.
             string CloneFactorMin = "0.01";
             string CloneFactorMax = "10";

@@ -276,13 +276,13 @@ namespace ZENRATOR.Operator
             System.Collections.Hashtable HashPara3 = new System.Collections.Hashtable();
             float fMuRate=0.1f;
             AiParameter muPara = new AiParameter();
-            muPara.Type = ParameterType.Double;
+            muPara.Type = ParameterType.enumDouble;
             muPara.Caption = TextString.MutateRate;
             muPara.Description = TextString.MutateRateDes; 
             muPara.Name = "MutateRate";
             muPara.Value = fMuRate;
             // The range below bounds the value the user may set; the code here does not check it.
-            muPara.DomainType = enumParasDomain.Range;
+            muPara.DomainType = enumParasDomain.enumDomainExtent;
 
             string minValue = "0.001";//最小值
             string maxValue = "0.8";//最大值

@@ -207,8 +207,8 @@ namespace ZENRATOR.Operator
             ap0_0_0.Description = TextString.SelectionRatioDes;
             ap0_0_0.Name = strTempName;
             ap0_0_0.Value = dTempD;
-            ap0_0_0.Type = ParameterType.TypeSingle;
-            ap0_0_0.DomainType = enumParasDomain.Range;
+            ap0_0_0.Type = ParameterType.enumFloat;
+            ap0_0_0.DomainType = enumParasDomain.enumDomainExtent;
             // The ratio is limited to 0.1 to 1. At 1 the selection size equals the whole
             // population size.
             String strTempMinVal = "0.1";

@@ -257,14 +257,14 @@ namespace ZENRATOR.Operator
                 for (int i = 0; i < nMOProblem.Objectives.Count; i++)
                 {
                     AiParameter MuPara = new AiParameter();
-                    MuPara.Type = ParameterType.Double;
+                    MuPara.Type = ParameterType.enumDouble;
                     MuPara.Caption = nMOProblem.Objectives[i].Caption;
                     MuPara.Description = "The weight of "+nMOProblem.Objectives[i].Caption;
                     MuPara.Name = nMOProblem.Objectives[i].Name;
                     // Every objective starts with the same weight, so by default they count
                     // equally; the range below is only metadata and is not enforced.
                     MuPara.Value = 0.05;
-                    MuPara.DomainType = enumParasDomain.Range;
+                    MuPara.DomainType = enumParasDomain.enumDomainExtent;
 
                     string minValue = "0.01";//最小值
                     string maxValue = "1.0";//最大值

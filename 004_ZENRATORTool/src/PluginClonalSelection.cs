@@ -343,6 +343,7 @@ namespace ZENRATOR.Tool
 
                 nApp.OnIterationCompleted +=
                     nApp_OnIterationCompleted;
+                nApp.OnModifyParameters += nApp_OnModifyParameters;
 
                 nApp.AlgorithmSettings = this.m_Settings;
 
@@ -432,6 +433,20 @@ namespace ZENRATOR.Tool
             catch
             {
             }
+        }
+
+        // The run waits while the wizard shows its settings in ModifyParametersMode on the main
+        // window's thread; the mode is set after the wizard's own Load has refreshed its pages.
+        void nApp_OnModifyParameters(object sender, OnModifyParametersArgs e)
+        {
+            this.m_Host.SOTools.Invoke(new Action(() =>
+            {
+                frmClonalSelection frm = new frmClonalSelection();
+                frm.Settings = (CSAlgorithmSettings)e.Settings;
+                frm.Host = this.m_Host;
+                frm.Load += (s, a) => frm.ModifyParametersMode = true;
+                frm.ShowDialog();
+            }));
         }
 
         private delegate void PerformUIRfresh(OnZENRATORIterationCompletedEventArgs e);

@@ -76,13 +76,13 @@ namespace ZENRATOR.TSPProblem
             op.Name = "KOpt";
                    //添加运行参数
             AiParameter KOptIter = new AiParameter();
-            KOptIter.Type = ParameterType.IntegerPara;
+            KOptIter.Type = ParameterType.enumInt;
             KOptIter.Caption = "Iteration";
             KOptIter.Name = "Iteration";
             KOptIter.Description = "Iterations";
             int KOptIterdefalutvalue = 1;
             KOptIter.Value = KOptIterdefalutvalue;
-            KOptIter.DomainType = enumParasDomain.DigitalRang;
+            KOptIter.DomainType = enumParasDomain.enumDomainExtent;
             string minvalueofiter = "1";
             string maxvalueofiter = "20";
             List<string> KOptIterDomain = new List<string>();
@@ -346,7 +346,7 @@ namespace ZENRATOR.TSPProblem
             // another randomly chosen position. Swapping keeps the genes a permutation of the
             // cities.
             CSTSPAntibody FLPAb = (CSTSPAntibody)Antibody;
-            uint FLPLength = FLPAb.AntibodyLength;
+            long FLPLength = FLPAb.AntibodyLength;
             int i = 0;
             for (i = 0; i < FLPLength; i++)
             {

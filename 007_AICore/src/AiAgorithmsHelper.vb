@@ -7,7 +7,7 @@ Public Class AiAgorithmsHelper
   Private m_Random As Random = New Random
   Public Sub New()
     Dim id As Integer = System.Threading.Thread.CurrentThread.ManagedThreadId
-    Dim t As Integer = DateTime.Now.Ticks
+    Dim t As Integer = CInt(DateTime.Now.Ticks Mod 100000)
     Dim seedint As Integer = t * id + id + t \ id
     m_Random = New Random(seedint)
   End Sub

@@ -20,6 +20,24 @@ Public Enum OperatorType
     enumMultiObjectiveProcesscor
     enumUpdateParticlePos
     enumUpdatePara
+    ''' <summary>
+    ''' Other names of the same step types, as the operator plug-ins and the settings file use them.
+    ''' </summary>
+    Selection = enumSelectionOperator
+    ReSelectAb = enumSelectionOperator
+    Cloning = enumClonalOperator
+    Clone = enumClonalOperator
+    Mutation = enumMutationOperator
+    Mutator = enumMutationOperator
+    ReClone = enumMutationOperator
+    Evaluation = enumEvaluationOperator
+    Evaluator = enumEvaluationOperator
+    ReSelection = enumReSelectOperator
+    PopulationRegeneration = enumReplacementPopOperator
+    Replace = enumReplacementPopOperator
+    Custom = enumCustomOperator
+    UserDefined = enumCustomOperator
+    BaseOperator = enumCustomOperator
 End Enum
 
 #End Region

@@ -18,6 +18,17 @@ Public Enum TaskStatus
     StepByStep = 6
     ModifyParameters = 7
     Finished = 9
+    Free = 10
+    Browse = 11
+    Running = 12
+    Done = 13
+    Completed = 14
+    [Error] = 15
+    [Continue] = 16
+    Cancel = 17
+    ModifyParameter = 18
+    NextStep = 19
+    Pause = 20
 End Enum
 
 #End Region

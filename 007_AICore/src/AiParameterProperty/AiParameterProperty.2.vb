@@ -105,7 +105,7 @@ End Class
 ''' is still allowed, because GetStandardValuesExclusive is not overridden.
 ''' </summary>
 Public Class AiParametersEnumEditor
-    Inherits ComponentModel.StringConverter
+    Inherits StringConverter
 
     Private m_StandardValues As New List(Of String)
     Public Sub New(ByVal nStandardValues As List(Of String))

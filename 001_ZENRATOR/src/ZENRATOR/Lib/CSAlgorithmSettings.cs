@@ -44,6 +44,12 @@ namespace ZENRATOR.Lib
         private AiPluginHelper m_PluginHelper = new AiPluginHelper();
 
         #region override method
+        // The population page is the tool's own wizard step, so no panel is given here.
+        public override AiCustomStepUI Get_PopParametersUI()
+        {
+            return null;
+        }
+
         //---------------------------------------------------------------
         // funcname : CSAlgorithmSettings
         // usage    : 构造函数
@@ -344,10 +350,9 @@ namespace ZENRATOR.Lib
                         {
                             condition.UseAffinityLimit = true;
                         }
-                        int maxAffinityValue = 100;
-                        // The affinity limit is parsed as an integer, so a fractional value such
-                        // as 0.95 fails to parse and becomes 0.
-                        int.TryParse(maxAffinity.GetAttribute("value"), out maxAffinityValue);
+                        double maxAffinityValue = 100;
+                        // A missing or invalid value gives 0.
+                        double.TryParse(maxAffinity.GetAttribute("value"), out maxAffinityValue);
                         condition.MaxAffinity = maxAffinityValue;
                     }
                 }
