@@ -88,11 +88,8 @@ namespace ZENRATOR.Operator
                 antibodies.AddRange(pool.Take(size));
                 population.NewAntibodies.RemoveAll(ab => antibodies.Contains(ab));
                 // Banker's rounding, as in CSPopulation: 0.1 of 85 replaces 8.
-                int replace = Math.Min((int)Math.Round(Convert.ToDouble(ratio.Value.ToString()) * size), size);
-                while (antibodies.Count > size - replace)
-                {
-                    antibodies.RemoveAt(antibodies.Count - 1);
-                }
+                int replace = Math.Min((int)Math.Round(Convert.ToDouble(ratio.Value.ToString()) * size), antibodies.Count);
+                antibodies.RemoveRange(antibodies.Count - replace, replace);
                 while (antibodies.Count < size)
                 {
                     Antibody ab = population.ProblemInfo.CreateAb();
