@@ -99,7 +99,7 @@ namespace ZENRATOR.Lib
             }
         }
 
-        // 按顺序执行各操作过程; 多目标问题在评估之后由多目标处理器计算亲和度
+        // 按顺序执行各操作过程; 多目标问题在评估与种群更新(新抗体)之后由多目标处理器计算亲和度
         private bool NextGeneration(ref string nErrorStr)
         {
             IOptimizationProblem problem = AlgorithmSettings.SpatialOptimizationProblem;
@@ -110,7 +110,8 @@ namespace ZENRATOR.Lib
                     nErrorStr = step.Caption + ": " + nErrorStr;
                     return false;
                 }
-                if (step.OperatorType == OperatorType.Evaluation && problem.Objectives.Count > 1
+                bool evaluated = step.OperatorType == OperatorType.Evaluation || step.OperatorType == OperatorType.PopulationRegeneration;
+                if (evaluated && problem.Objectives.Count > 1
                     && !problem.MultiObjectiveProcessor.Execute(m_Population, ref nErrorStr))
                 {
                     return false;
