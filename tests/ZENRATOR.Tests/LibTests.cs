@@ -157,7 +157,7 @@ namespace ZENRATOR.Tests
             Assert.True(Load(file, out CSAlgorithmSettings settings, out string message), message);
             CSTSPProblem problem = Assert.IsType<CSTSPProblem>(settings.SpatialOptimizationProblem);
             Assert.Equal(Path.Combine(dir, "cities.shp"), problem.CityFile);
-            Assert.Equal(Data.Steps().Select(s => s.OperatorType), settings.OperateSteps.Select(s => s.OperatorType));
+            Assert.Equal(Data.Steps().Select(s => (int)s.OperatorType), settings.OperateSteps.Select(s => (int)s.OperatorType));
             Assert.Equal("ReSelectionOperator", settings.OperateSteps[4].OperatorInfo.Name);
             Assert.Equal(0.3f, ((AiParameter)settings.OperateSteps[0].Parameters["SelectionRatio"]).Value);
             Assert.Equal(30, settings.PopulationSize);
