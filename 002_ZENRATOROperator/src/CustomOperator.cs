@@ -148,12 +148,8 @@ namespace ZENRATOR.Operator
 
             if (m_CurUsedFunctionName=="DefaultCustomMethod")
             {
-                // The default method's parameter table is created empty, so this returns null
-                // unless something adds "OperatorName" before Execute; reading para.Value then
-                // throws, and there is no try/catch here.
-                AiParameter para = (AiParameter)curAiFunction.Parameters["OperatorName"];//Key:算子名
-                // The cast requires the stored value to be a string.
-                string operatorName = (string)para.Value;                                //开始指定的算子名
+                // The problem's operator chosen for this step (Step 5 or the settings file).
+                string operatorName = m_CustomAntibodyOperator.Name;                     //开始指定的算子名
                 IOptimizationProblem problemInfo = m_OperatePopulation.ProblemInfo;      //优化问题类
                 List<Antibody> abs = m_OperatePopulation.NewAntibodies;                 //群体的个体
                 for (int i = 0; i < abs.Count; i++)
@@ -191,8 +187,7 @@ namespace ZENRATOR.Operator
             function.Name = "DefaultCustomMethod";
 
             System.Collections.Hashtable HashPara = new System.Collections.Hashtable();
-            // The table starts empty so Get_Parameters returns an object rather than null;
-            // "OperatorName" must be added to it from outside.
+            // The table starts empty so Get_Parameters returns an object rather than null.
             function.Parameters = HashPara;
 
             m_FunctionNames.Add(function.Name, function);//把算法添加到算法列表中

@@ -83,11 +83,11 @@ namespace ZENRATOR.OptimalMonitoringNetwork
             this.txtMemo.BackColor = SystemColors.Info;
             this.txtMemo.Name = "txtMemo";
             this.txtMemo.ReadOnly = true;
-            this.txtMemo.Text = TextString.EncodeDes;
             resources.ApplyResources(this, "$this");
             this.Controls.Add(this.groupBox2);
             this.Controls.Add(this.groupBox1);
             this.Name = "OMNCustomEncodeUI";
+            this.Load += (sender, e) => this.txtMemo.Text = TextString.EncodeDes;
             this.groupBox1.ResumeLayout(false);
             this.groupBox1.PerformLayout();
             this.groupBox2.ResumeLayout(false);

@@ -55,11 +55,11 @@ namespace ZENRATOR.OptimalMonitoringNetwork
             this.txtMemo.BackColor = SystemColors.Info;
             this.txtMemo.Name = "txtMemo";
             this.txtMemo.ReadOnly = true;
-            this.txtMemo.Text = TextString.OutputDes;
             resources.ApplyResources(this, "$this");
             this.Controls.Add(this.groupBox2);
             this.Controls.Add(this.groupBox1);
             this.Name = "OMNOutputConfigUI";
+            this.Load += (sender, e) => this.txtMemo.Text = TextString.OutputDes;
             this.groupBox1.ResumeLayout(false);
             this.groupBox1.PerformLayout();
             this.groupBox2.ResumeLayout(false);

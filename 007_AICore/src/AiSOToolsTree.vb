@@ -92,6 +92,7 @@ Public Class AiSOToolsTree
                             Dim SOTool As ISOTool = CType(Activator.CreateInstance(t), ISOTool)
                             If SOTool Is Nothing Then Continue For
                             SOTool.Host = m_Host
+                            SOTool.InitializeTool()
                             AddToolToTree(SOTool)
                         Catch
                         End Try

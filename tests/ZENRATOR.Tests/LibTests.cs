@@ -91,6 +91,19 @@ namespace ZENRATOR.Tests
         }
 
         [Fact]
+        public void CustomStepRunsTheProblemsChosenOperator()
+        {
+            CSPopulation population = Data.Population(Data.Tsp(Data.Folder()));
+            Run(new SelectionOperator(), population);
+            CustomOperator custom = new CustomOperator();
+            AiStepInfo step = new AiStepInfo { OperatorType = OperatorType.Custom, OperatorInfo = custom };
+            string message = "";
+            Assert.False(step.Execute(population, ref message));
+            custom.CustomAntibodyOperator = (AiFuntionInfo)population.ProblemInfo.CustomOperators["KOpt"];
+            Assert.True(step.Execute(population, ref message));
+        }
+
+        [Fact]
         public void ReselectionKeepsTheBestInMemory()
         {
             CSPopulation population = Data.Population(Data.Tsp(Data.Folder()));
