@@ -349,7 +349,7 @@ namespace ZENRATOR.OptimalMonitoringNetwork
                 // MutateAb is the only step that avoids repeats.
                 for (int i = 0; i < m_NewStationCount; i++)
                 {
-                    int nStationID = m_AgorithmsHelper.NextRandomNumber(0, m_CandidateStations.Features.Count - 1);
+                    int nStationID = m_AgorithmsHelper.NextRandomNumber(0, m_CandidateStations.Features.Count);
                     nAB.AddGene(nStationID);
                 }
 
@@ -458,7 +458,7 @@ namespace ZENRATOR.OptimalMonitoringNetwork
                 // genes, about 0.5 genes change per call.
                 if (nRand < nMuatorRate)//变异
                 {
-                    int nTempGene = m_AgorithmsHelper.NextRandomNumber(0, m_CandidateStationsCount-1);
+                    int nTempGene = m_AgorithmsHelper.NextRandomNumber(0, m_CandidateStationsCount);
                     List<int> nGenes = (List<int>)nAB.Genes;
                     bool nNotHas = true;
                     // The replacement is redrawn until it matches no gene now in the antibody,
@@ -468,7 +468,7 @@ namespace ZENRATOR.OptimalMonitoringNetwork
                     {
                         if (nGenes.Contains(nTempGene))//发现是重复数据
                         {
-                            nTempGene = m_AgorithmsHelper.NextRandomNumber(0, m_CandidateStationsCount-1);
+                            nTempGene = m_AgorithmsHelper.NextRandomNumber(0, m_CandidateStationsCount);
                         }
                         else
                         {

@@ -147,15 +147,19 @@ namespace ZENRATOR.Tests
         public void AntibodiesHoldNewStationCountCandidatesAndMutationNeverRepeats()
         {
             CSOMNProblem problem = Problem(Data.Folder(), 2);
-            for (int i = 0; i < 20; i++)
+            List<int> drawn = new List<int>();
+            for (int i = 0; i < 100; i++)
             {
                 Antibody ab = problem.CreateAb();
                 Assert.Equal(2, ab.AntibodyLength);
-                Assert.All((List<int>)ab.Genes, g => Assert.InRange(g, 0, 4));
                 Antibody mutated = Stations(0, 1);
                 problem.MutateAb(ref mutated, 1.0);
                 Assert.Equal(2, ((List<int>)mutated.Genes).Distinct().Count());
+                drawn.AddRange((List<int>)ab.Genes);
+                drawn.AddRange((List<int>)mutated.Genes);
             }
+            // Every candidate, the last one too, can be chosen.
+            Assert.Equal(Enumerable.Range(0, 5), drawn.Distinct().OrderBy(g => g));
         }
 
         [Fact]
