@@ -96,6 +96,24 @@ Public Class HelperTests
     End Sub
 End Class
 
+Public Class ParameterGridTests
+    <Fact>
+    Public Sub RangedParameterTakesTypedTextAndTheNumberBoxValue()
+        Dim parameter As New AiParameter With {.Caption = "Selection Ratio", .Value = 0.1F,
+            .Type = ParameterType.enumFloat, .DomainType = enumParasDomain.enumDomainExtent,
+            .DomainValues = New List(Of String) From {"0.1", "1"}}
+        Dim rows As New AiParameterProperty.AiOperatorParameters()
+        rows.Add(New AiParameterProperty.AiParameterProperty(parameter, "Selection"))
+        Dim row As System.ComponentModel.PropertyDescriptor = rows.GetProperties(New Attribute() {})(0)
+        For Each input As Object In New Object() {(0.3).ToString(), 0.5D}
+            Dim converter As System.ComponentModel.TypeConverter = row.Converter
+            Assert.True(converter.CanConvertFrom(input.GetType()))
+            row.SetValue(rows, converter.ConvertFrom(input))
+            Assert.Equal(CDbl(input), CDbl(parameter.Value), 6)
+        Next
+    End Sub
+End Class
+
 Public Class MainWindowTests
     <Fact>
     Public Sub MainWindowJoinsItsControlsInTheHost()

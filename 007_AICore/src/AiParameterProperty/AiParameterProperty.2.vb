@@ -144,6 +144,17 @@ Public Class AiParametersConverter
         m_ValueType = nParaType
     End Sub
     ''' <summary>
+    ''' Text and the numbers the range editor hands back (a Decimal) are accepted, as ConvertFrom
+    ''' parses them through their text form.
+    ''' </summary>
+    Public Overrides Function CanConvertFrom(ByVal context As System.ComponentModel.ITypeDescriptorContext, ByVal sourceType As System.Type) As Boolean
+        If sourceType Is GetType(String) OrElse sourceType Is GetType(Decimal) OrElse sourceType Is GetType(Double) _
+            OrElse sourceType Is GetType(Single) OrElse sourceType Is GetType(Integer) OrElse sourceType Is GetType(Long) Then
+            Return True
+        End If
+        Return MyBase.CanConvertFrom(context, sourceType)
+    End Function
+    ''' <summary>
     ''' Parses the text according to the parameter type, using the current culture. Unparsable text,
     ''' or any other type, falls through to the base converter.
     ''' </summary>
