@@ -286,6 +286,28 @@ Public MustInherit Class AiAlgorithmSettings
                 Return False
             End If
 
+            ' A problem with several objectives gets back the processor that was saved with it,
+            ' from the operator folder, with its function and weights.
+            Dim nMOProcessorNode As XmlElement = nProbleDefNode.SelectSingleNode("./MultiObjectiveProcessor")
+            If Me.m_Problem.Objectives.Count > 1 AndAlso nMOProcessorNode IsNot Nothing Then
+                Dim nMOLibFullName As String = Me.m_OperatorFolder & nMOProcessorNode.GetAttribute("Library") & ".dll"
+                If System.IO.File.Exists(nMOLibFullName) = False Then
+                    nErrorStr = TextString.ErrorOperatorPluginnotexist
+                    Return False
+                End If
+                Dim nMOProcessor As AiMOProcessor = Me.m_PluginHelper.LoadLibrary(nMOLibFullName, nMOProcessorNode.GetAttribute("Class"))
+                If nMOProcessor Is Nothing Then
+                    nErrorStr = TextString.ErrorInvalidateMOP
+                    Return False
+                End If
+                nMOProcessor.InitialParameters(Me.m_Problem)
+                nMOProcessor.MethodName = nMOProcessorNode.GetAttribute("Function")
+                For Each nWeight As DictionaryEntry In nMOProcessor.Get_Parameters(nMOProcessor.MethodName)
+                    Get_ParametersSetting(nMOProcessorNode, nWeight.Value)
+                Next
+                Me.m_Problem.MultiObjectiveProcessor = nMOProcessor
+            End If
+
             Dim nProblemOperators = Me.m_Problem.CustomOperators
             ' With no custom operators, the contents of Operators are ignored and the load
             ' succeeds.

@@ -139,6 +139,32 @@ namespace ZENRATOR.Tests
         }
     }
 
+    public class MultiObjectiveSettingsTests
+    {
+        [Fact]
+        public void SavedProcessorAndWeightsLoadBackWithTheProblem()
+        {
+            string dir = Data.Folder();
+            CSTSPProblem tsp = Data.Tsp(dir);
+            TwoObjectiveTsp problem = new TwoObjectiveTsp { CityFile = tsp.CityFile, TSPPathFile = tsp.TSPPathFile };
+            WeightBasedProcessor processor = new WeightBasedProcessor();
+            processor.InitialParameters(problem);
+            processor.MethodName = "DefaultMO";
+            ((AiParameter)processor.Get_Parameters("DefaultMO")["FirstCityPosition"]).Value = 0.7;
+            problem.MultiObjectiveProcessor = processor;
+            string file = Path.Combine(dir, "mo.cfg");
+            string message = "";
+            Assert.True(Data.Settings(problem).Save(file, ref message), message);
+
+            CSAlgorithmSettings settings = new CSAlgorithmSettings { ProblemFolder = Path.GetDirectoryName(GetType().Assembly.Location) + Path.DirectorySeparatorChar };
+            Assert.True(settings.Load(file, "AIS.ZENRATOR", ref message), message);
+            AiMOProcessor loaded = Assert.IsType<TwoObjectiveTsp>(settings.SpatialOptimizationProblem).MultiObjectiveProcessor;
+            Assert.IsType<WeightBasedProcessor>(loaded);
+            Assert.Equal("DefaultMO", loaded.MethodName);
+            Assert.Equal(new object[] { 0.05, 0.7 }, new[] { "RouteLength", "FirstCityPosition" }.Select(name => ((AiParameter)loaded.Get_Parameters("DefaultMO")[name]).Value));
+        }
+    }
+
     /// <summary>A user's problem with a second objective: the position of city 0 in the tour, larger is better.</summary>
     public class TwoObjectiveTsp : CSTSPProblem, IOptimizationProblem
     {
@@ -154,6 +180,17 @@ namespace ZENRATOR.Tests
         }
 
         public new AiMOProcessor MultiObjectiveProcessor { get; set; }
+
+        // Loaded back from the tests' own assembly, as a user's plug-in from Problems/.
+        public new string LibraryName
+        {
+            get { return "ZENRATOR.Tests"; }
+        }
+
+        public new string ClassName
+        {
+            get { return "TwoObjectiveTsp"; }
+        }
 
         public new double EvaluateAb(ref Antibody ab)
         {

@@ -100,8 +100,23 @@ namespace ZENRATOR.Tool.Steps
             {
                 // Reloading on each refresh builds fresh processor instances, each initialised
                 // against the current problem.
+                AiMOProcessor processor = AlgorithmSettings.SpatialOptimizationProblem.MultiObjectiveProcessor;
                 LoadOperators();
                 this.Enabled = true;
+                // A processor the problem already holds (a loaded set-up) is shown as chosen, with
+                // the problem's own instance, so its weights stay.
+                foreach (TreeNode tn in this.twClass.Nodes)
+                {
+                    AiMOProcessor op = (AiMOProcessor)tn.Tag;
+                    if (processor != null && op.Library == processor.Library && op.Name == processor.Name)
+                    {
+                        tn.Tag = processor;
+                        m_MOOperators[op.Library + "." + op.Name] = processor;
+                        this.twClass.SelectedNode = tn;
+                        this.twFunction.SelectedNode = this.twFunction.Nodes[processor.MethodName];
+                        break;
+                    }
+                }
             }
             else
             {
