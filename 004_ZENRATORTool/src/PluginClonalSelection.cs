@@ -219,14 +219,10 @@ namespace ZENRATOR.Tool
 
                 try
                 {
-                    ParameterizedThreadStart pts = new ParameterizedThreadStart(StartTask);
-                    Thread pth = new Thread(pts);
-                    // The worker uses the application culture so that the times and numbers it
-                    // formats match the UI.
-                    pth.CurrentCulture = System.Windows.Forms.Application.CurrentCulture;
-                    pth.CurrentUICulture = System.Windows.Forms.Application.CurrentCulture;
+                    // The run is a thread-pool work item, so the tool tree sees a busy worker
+                    // and refuses a second start until it ends.
                     // The run mode is passed as a boxed bool and cast back in StartTask.
-                    pth.Start(bIsGeneration);
+                    ThreadPool.QueueUserWorkItem(new WaitCallback(StartTask), bIsGeneration);
                 }
                 catch (Exception ex)
                 {
@@ -304,6 +300,10 @@ namespace ZENRATOR.Tool
         {
             try
             {
+                // The worker uses the application culture so that the times and numbers it
+                // formats match the UI.
+                Thread.CurrentThread.CurrentCulture = System.Windows.Forms.Application.CurrentCulture;
+                Thread.CurrentThread.CurrentUICulture = System.Windows.Forms.Application.CurrentCulture;
                 System.Console.WriteLine(System.Windows.Forms.Application.CurrentCulture.DisplayName);
                 System.Console.WriteLine(System.Threading.Thread.CurrentThread.CurrentCulture.DisplayName);
 

@@ -178,8 +178,8 @@ namespace ZENRATOR.Tool
                     btnSolvingByGene.Enabled = true;
                 }
 
-                // Index 0 is skipped here too; btnLoadConfig_Click refreshes Step1 on its own
-                // before calling this method.
+                // Index 0 is skipped here too; btnLoadConfig_Click and the form's Load refresh
+                // Step1 on their own before calling this method.
                 for (int i = 1; i < m_StepControls.Count; i++)
                 {
                     m_StepControls[i].RefreshControlState();
@@ -536,6 +536,7 @@ namespace ZENRATOR.Tool
             // folder beside the executing assembly.
             string dllPath = System.IO.Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly().Location);
             m_Step1.GetProblems(dllPath + "\\Problems");
+            m_Step1.RefreshControlState();
             // This refreshes after the problems are listed so tabs and buttons match whatever
             // problem the settings now hold.
             RefreshControlsState();

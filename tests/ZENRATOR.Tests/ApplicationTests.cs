@@ -93,6 +93,15 @@ namespace ZENRATOR.Tests
         }
 
         [Fact]
+        public void EventsCarryAMaximumRaisedDuringTheRun()
+        {
+            CSApplication app = App();
+            app.OnIterationCompleted += (sender, e) => { if (e.CurGeneration == 2) app.AlgorithmSettings.TerminateCondition.MaxGeneration = 8; };
+            Assert.True(Run(app, out string message), message);
+            Assert.Equal(new[] { 5, 5, 8, 8, 8, 8, 8, 8 }, m_Events.Select(e => e.MaxGeneration));
+        }
+
+        [Fact]
         public void CancelEndsTheRunWithAMessage()
         {
             CSApplication app = App();

@@ -85,63 +85,170 @@ namespace ZENRATOR.Tests
                 settings.OperateSteps.Select(s => s.OperatorInfo.Name));
         }
 
-        [Fact]
-        public void ToolSolvesASetupLoadedInItsWizard()
+        // A TSP set-up within the wizard's bounds (at least 64 antibodies and 20 generations), saved as a .cfg.
+        private static string SavedSetup(string dir)
         {
-            string dir = Data.Folder();
             string cfg = Path.Combine(dir, "tsp.cfg");
             string message = "";
-            // Within the wizard's bounds: at least 64 antibodies and 20 generations.
             CSAlgorithmSettings settings = Data.Settings(Data.Tsp(dir));
             settings.PopulationSize = 64;
             settings.TerminateCondition.MaxGeneration = 20;
             Assert.True(settings.Save(cfg, ref message), message);
+            return cfg;
+        }
 
+        // The main window's parts in a host, as the program joins them.
+        private static AiHost Host(Form window)
+        {
+            AiSOToolsTree tree = new AiSOToolsTree();
+            DotSpatial.Controls.Map map = new DotSpatial.Controls.Map();
+            Chart chart = new Chart();
+            chart.ChartAreas.Add("Run Graph");
+            chart.Titles.Add("");
+            RichTextBox output = new RichTextBox();
+            ConsoleRichTextBoxWriter writer = new ConsoleRichTextBoxWriter(output);
+            ToolStrip strip = new ToolStrip();
+            AIProgressBar progress = new AIProgressBar();
+            strip.Items.Add(progress);
+            window.Controls.AddRange(new Control[] { tree, map, chart, output, strip });
+            window.Show();
+            AiHost host = new AiHost(map, tree, writer, writer, progress, chart);
+            tree.ToolHost = host;
+            return host;
+        }
+
+        // Hands each window that opens (a modal wizard or message box) to the answer once, on the UI thread.
+        private static Timer Answer(Action<Form> answer)
+        {
+            Timer timer = new Timer { Interval = 100 };
+            HashSet<Form> answered = new HashSet<Form>();
+            timer.Tick += (sender, e) =>
+            {
+                foreach (Form form in Application.OpenForms.Cast<Form>().Where(f => f.Visible && f.Modal && answered.Add(f)).ToList())
+                {
+                    answer(form);
+                }
+            };
+            timer.Start();
+            return timer;
+        }
+
+        private static void LoadAndPress(frmClonalSelection wizard, string cfg, string button)
+        {
+            string error = "";
+            Assert.True(wizard.Settings.Load(cfg, "AIS.ZENRATOR", ref error), error);
+            wizard.RefreshControlsState();
+            typeof(frmClonalSelection).GetMethod(button, BindingFlags.NonPublic | BindingFlags.Instance).Invoke(wizard, new object[] { null, EventArgs.Empty });
+        }
+
+        private static void WaitFor(Func<bool> done)
+        {
+            Stopwatch clock = Stopwatch.StartNew();
+            while (!done() && clock.Elapsed.TotalSeconds < 30)
+            {
+                Application.DoEvents();
+                System.Threading.Thread.Sleep(20);
+            }
+            Application.DoEvents();
+        }
+
+        private static T Find<T>(Control parent, string name) where T : Control
+        {
+            return (T)parent.Controls.Find(name, true).Single();
+        }
+
+        [Fact]
+        public void ToolSolvesASetupLoadedInItsWizard()
+        {
+            string dir = Data.Folder();
+            string cfg = SavedSetup(dir);
             using (Form window = new Form())
             {
-                AiSOToolsTree tree = new AiSOToolsTree();
-                DotSpatial.Controls.Map map = new DotSpatial.Controls.Map();
-                Chart chart = new Chart();
-                chart.ChartAreas.Add("Run Graph");
-                chart.Titles.Add("");
-                RichTextBox output = new RichTextBox();
-                ConsoleRichTextBoxWriter writer = new ConsoleRichTextBoxWriter(output);
-                ToolStrip strip = new ToolStrip();
-                AIProgressBar progress = new AIProgressBar();
-                strip.Items.Add(progress);
-                window.Controls.AddRange(new Control[] { tree, map, chart, output, strip });
-                window.Show();
-                AiHost host = new AiHost(map, tree, writer, writer, progress, chart);
+                AiHost host = Host(window);
                 PluginClonalSelection tool = new PluginClonalSelection { Host = host };
-
                 // The wizard is modal: when it opens, load the .cfg into it and press Solve.
-                Timer timer = new Timer { Interval = 100 };
-                timer.Tick += (sender, e) =>
-                {
-                    frmClonalSelection wizard = Application.OpenForms.OfType<frmClonalSelection>().FirstOrDefault();
-                    if (wizard == null || !wizard.Visible) return;
-                    timer.Stop();
-                    string error = "";
-                    Assert.True(wizard.Settings.Load(cfg, "AIS.ZENRATOR", ref error), error);
-                    wizard.RefreshControlsState();
-                    typeof(frmClonalSelection).GetMethod("btnOK_Click", BindingFlags.NonPublic | BindingFlags.Instance).Invoke(wizard, new object[] { null, EventArgs.Empty });
-                };
-                timer.Start();
+                Timer timer = Answer(form => LoadAndPress((frmClonalSelection)form, cfg, "btnOK_Click"));
                 Assert.True(tool.StartISOTool(host));
+                timer.Stop();
 
-                Stopwatch clock = Stopwatch.StartNew();
-                while (!output.Text.Contains("finished!") && clock.Elapsed.TotalSeconds < 30)
-                {
-                    Application.DoEvents();
-                    System.Threading.Thread.Sleep(20);
-                }
-                Application.DoEvents();
+                RichTextBox output = ((ConsoleRichTextBoxWriter)host.ConsoleOutput).TextBox;
+                WaitFor(() => output.Text.Contains("finished!"));
                 Assert.Equal(6, new ShapefileDataProvider().Open(Path.Combine(dir, "route.shp")).Features.Count);
+                Chart chart = host.GraphControl;
                 Assert.Equal(new[] { "Max", "Min", "Mean" }, chart.Series.Select(s => s.Name));
                 Assert.All(chart.Series, s => Assert.Equal(20, s.Points.Count));
                 Assert.Equal(20, output.Text.Split('\n').Count(line => line.Contains(" | ")));
-                Assert.Equal(2, map.Layers.Count);
+                Assert.Equal(2, host.MapControl.Layers.Count);
                 Assert.Equal(TaskStatus.Free, host.TrackCancel.TaskStatus);
+            }
+        }
+
+        [Fact]
+        public void TreeRefusesASecondStartUntilTheRunEnds()
+        {
+            string cfg = SavedSetup(Data.Folder());
+            using (Form window = new Form())
+            {
+                AiHost host = Host(window);
+                AiSOToolsTree tree = (AiSOToolsTree)host.SOTools;
+                tree.SOToolsDir = Path.GetDirectoryName(typeof(PluginClonalSelection).Assembly.Location);
+                tree.LoadSOTools();
+                tree.SelectedNode = tree.Nodes[0].Nodes[0];
+                MethodInfo doubleClick = typeof(Control).GetMethod("OnMouseDoubleClick", BindingFlags.NonPublic | BindingFlags.Instance);
+                MouseEventArgs onTool = new MouseEventArgs(MouseButtons.Left, 2, tree.SelectedNode.Bounds.X + 2, tree.SelectedNode.Bounds.Y + 2, 0);
+                List<string> opened = new List<string>();
+                // The first wizard solves step by step; any later window is recorded and closed.
+                Timer timer = Answer(form =>
+                {
+                    opened.Add(form is frmClonalSelection ? "wizard" : form.Text);
+                    if (opened.Count == 1)
+                        LoadAndPress((frmClonalSelection)form, cfg, "btnSolvingByGene_Click");
+                    else
+                        form.Close();
+                });
+                doubleClick.Invoke(tree, new object[] { onTool });
+                RichTextBox output = ((ConsoleRichTextBoxWriter)host.ConsoleOutput).TextBox;
+                WaitFor(() => output.Text.Contains(" | "));
+                doubleClick.Invoke(tree, new object[] { onTool });
+                Assert.Equal(new[] { "wizard", "Wait" }, opened);
+
+                host.TrackCancel.Cancel();
+                WaitFor(() => output.Text.Contains("canceled"));
+                System.Threading.Thread.Sleep(500);
+                doubleClick.Invoke(tree, new object[] { onTool });
+                timer.Stop();
+                Assert.Equal(new[] { "wizard", "Wait", "wizard" }, opened);
+            }
+        }
+
+        [Fact]
+        public void WizardShowsTheSetupsProblemAndLoadReturnsToTheFirstPage()
+        {
+            string cfg = SavedSetup(Data.Folder());
+            CSAlgorithmSettings settings = new CSAlgorithmSettings();
+            string message = "";
+            Assert.True(settings.Load(cfg, "AIS.ZENRATOR", ref message), message);
+            using (frmClonalSelection wizard = new frmClonalSelection { Settings = settings })
+            {
+                wizard.Show();
+                Assert.Equal(settings.SpatialOptimizationProblem.Caption, Find<ComboBox>(wizard, "cmbProblem").Text);
+
+                // Click the last tab, then Load... the .cfg through the file dialog.
+                AI.Core.Controls.Slider slider = Find<AI.Core.Controls.Slider>(wizard, "slider1");
+                typeof(Control).GetMethod("OnMouseDown", BindingFlags.NonPublic | BindingFlags.Instance).Invoke(slider,
+                    new object[] { new MouseEventArgs(MouseButtons.Left, 1, 5, 6 * slider.TabHeight + 5, 0) });
+                Assert.Empty(wizard.Controls.Find("cmbProblem", true));
+                Timer timer = Answer(form =>
+                {
+                    ComboBox fileName = form.Controls.OfType<ComboBox>().LastOrDefault(c => c.GetType() == typeof(ComboBox));
+                    if (fileName != null)
+                        fileName.Text = cfg;
+                    form.Controls.OfType<Button>().First(b => b.Text == "Open" || b.Text == "OK").PerformClick();
+                });
+                Find<Button>(wizard, "btnLoadConfig").PerformClick();
+                timer.Stop();
+                Assert.Equal(settings.SpatialOptimizationProblem.Caption, Find<ComboBox>(wizard, "cmbProblem").Text);
+                Assert.Equal(slider.Tabs[0], Find<Label>(wizard, "lblCurStepName").Text);
             }
         }
     }

@@ -115,6 +115,9 @@ Public Class Slider
         End Get
         Set(ByVal Value As Integer)
             mSelected = Value
+            ' Shows the tab's page and marks it, as a click on the tab does.
+            RaiseEvent SelectedIndexChanged(mSelected)
+            Me.Invalidate()
         End Set
     End Property
 #End Region

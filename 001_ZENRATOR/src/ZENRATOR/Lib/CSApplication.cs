@@ -75,7 +75,7 @@ namespace ZENRATOR.Lib
                     EventHandler<OnZENRATORIterationCompletedEventArgs> completed = OnIterationCompleted;
                     if (completed != null)
                     {
-                        completed(this, new OnZENRATORIterationCompletedEventArgs(m_Population.CurGeneration, m_Population.MaxGeneration,
+                        completed(this, new OnZENRATORIterationCompletedEventArgs(m_Population.CurGeneration, condition.MaxGeneration,
                             m_Population, m_Population.AffinityStatistic, m_Population.ObjectiveStatistic, m_Population.CountObjectiveValues));
                     }
                     // 时间限制以秒计, 与第6步界面一致
