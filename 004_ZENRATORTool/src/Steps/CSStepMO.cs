@@ -113,7 +113,6 @@ namespace ZENRATOR.Tool.Steps
                         tn.Tag = processor;
                         m_MOOperators[op.Library + "." + op.Name] = processor;
                         this.twClass.SelectedNode = tn;
-                        this.twFunction.SelectedNode = this.twFunction.Nodes[processor.MethodName];
                         break;
                     }
                 }
@@ -168,6 +167,8 @@ namespace ZENRATOR.Tool.Steps
                     {
                         this.twFunction.SelectedNode = this.twFunction.Nodes[0];
                     }
+                    // The processor's own function (one loaded with a set-up) is shown as chosen.
+                    this.twFunction.SelectedNode = this.twFunction.Nodes[op.MethodName];
                 }
             }
             catch
@@ -372,6 +373,7 @@ namespace ZENRATOR.Tool.Steps
             this.Controls.Add(this.groupBox2);
             this.Controls.Add(this.groupBox1);
             this.Name = "CSStepMO";
+            this.Size = new System.Drawing.Size(460, 375);
             this.groupBox1.ResumeLayout(false);
             this.groupBox2.ResumeLayout(false);
             this.groupBox3.ResumeLayout(false);
