@@ -159,7 +159,8 @@ namespace ZENRATOR.Operator
                     if (bCustomOperator == false)
                     {
                         // Stops at the first antibody the problem rejects, so earlier antibodies
-                        // stay changed and the list is not re-sorted.
+                        // stay changed and the list is not re-sorted; the run ends with the error.
+                        nErrorStr = string.Format(TextString.ErrorCustomOperatorFailed, operatorName);
                         return false;
                     }
                 }

@@ -180,13 +180,13 @@ namespace ZENRATOR.Operator
                 // message.
                 double fMax = abs[0].Affinity;
                 double fMin = abs[abs.Count - 1].Affinity;
-                // If every affinity is equal this is zero, and the division below gives NaN (0/0),
-                // which is passed on as the rate.
+                // If every affinity is equal this is zero, and every antibody then counts as the
+                // best.
                 double base_ = fMax - fMin;
                 for (int i = 0; i < abs.Count; i++)
                 {
                     Antibody cur = abs[i];
-                    double uiK = (cur.Affinity - fMin) / base_;
+                    double uiK = base_ == 0 ? 1 : (cur.Affinity - fMin) / base_;
                     // Example: the best antibody gives exp(-2)/(gen+1) ≈ 0.135/(gen+1), the worst
                     // gives 1/(gen+1); at generation 0 the rates are 0.135 and 1.0, at generation
                     // 4 they are 0.027 and 0.2.
@@ -217,13 +217,13 @@ namespace ZENRATOR.Operator
                 abs.Sort(new AntibodyCompare());
                 double fMax = abs[0].Affinity;
                 double fMin = abs[abs.Count - 1].Affinity;
-                // Equal affinities make this zero and the rate NaN, just as in the adaptive
-                // method.
+                // Equal affinities make this zero, and every antibody then counts as the best,
+                // just as in the adaptive method.
                 double base_ = fMax - fMin;
                 for (int i = 0; i < abs.Count; i++)
                 {
                     Antibody cur = abs[i];
-                    double uiK = (cur.Affinity - fMin) / base_;
+                    double uiK = base_ == 0 ? 1 : (cur.Affinity - fMin) / base_;
                     uiK = Math.Exp(-2 * uiK );
                     problemInfo.MutateAb(ref cur, uiK);
                 }

@@ -152,7 +152,7 @@ namespace ZENRATOR.OptimalMonitoringNetwork
             set
             {
                 m_ExistingStationFile = value;               
-                // Only this setter clears the loaded flag, which makes the next Initialization
+                // Setting either file clears the loaded flag, which makes the next Initialization
                 // reread both files.
                 m_ProblemInitialized = false;
             }
@@ -166,6 +166,7 @@ namespace ZENRATOR.OptimalMonitoringNetwork
             get { return m_CandidateStationFile; }
             set {
                  m_CandidateStationFile = value;                
+                 m_ProblemInitialized = false;
             }
         }
 
@@ -532,8 +533,11 @@ namespace ZENRATOR.OptimalMonitoringNetwork
             if (BestAntibody!=null && BestAntibody.Count>0)
             {
                 // This leaves a point file with a LocationID column and no features at the output
-                // path before it is opened below.
-                CheckResultFile();
+                // path before it is opened below, or fails the write when it cannot.
+                if (!CheckResultFile())
+                {
+                    return false;
+                }
                 ShapefileDataProvider providerWrite = new ShapefileDataProvider();
                 IFeatureSet resultfile = providerWrite.Open(m_OptimalLocationsFile);
                 // Only the first antibody in the list is written, as one point per gene.
@@ -565,7 +569,7 @@ namespace ZENRATOR.OptimalMonitoringNetwork
         /// <summary>
         /// 当设置了输出文件后就调用
         /// </summary>
-        private void CheckResultFile()
+        private bool CheckResultFile()
         {
             try
             {
@@ -598,7 +602,7 @@ namespace ZENRATOR.OptimalMonitoringNetwork
                         }
                         catch
                         {
-                            return;
+                            return false;
                         }
                     }
                     else//如果文件的格式正确，清除文件记录
@@ -633,8 +637,9 @@ namespace ZENRATOR.OptimalMonitoringNetwork
             }
             catch
             {
-                return;
+                return false;
             }
+            return true;
         }
         #region  执行自定义算子
         /// <summary>
@@ -694,6 +699,7 @@ namespace ZENRATOR.OptimalMonitoringNetwork
                 // A missing element or a non-numeric value throws, which lands in the catch and
                 // returns false.
                 m_NewStationCount = Convert.ToInt32(nNewStationsCount.GetAttribute("value").ToString());
+                m_ProblemInitialized = false;
 
                 //判断文件路径是否有效               
                 if (!File.Exists(m_CandidateStationFile))
@@ -813,6 +819,12 @@ namespace ZENRATOR.OptimalMonitoringNetwork
                     nErrorStr = "The number of new stations must grater than 0.";
                     return false;
                 }
+                // Mutation draws a site that no gene holds yet, so there must be one to spare.
+                if (m_NewStationCount >= nFeatures.Features.Count)
+                {
+                    nErrorStr = "The number of new stations must be less than the number of candidate stations.";
+                    return false;
+                }
 
                 return true;
             }
@@ -864,10 +876,10 @@ namespace ZENRATOR.OptimalMonitoringNetwork
                 XmlElement nOptimalLocationsFile = (XmlElement)nOutputNode.SelectSingleNode("./OptimalLocationsFile");
                 m_OptimalLocationsFile = nOptimalLocationsFile.GetAttribute("FileName");
                 //判断文件路径是否有效
-                if (!File.Exists(m_OptimalLocationsFile))
+                if (!Directory.Exists(Path.GetDirectoryName(m_OptimalLocationsFile)))
                 {
-                    // This is the same sample-folder fallback as in ReadEncodeParameters, applied
-                    // even though the output file may not exist yet.
+                    // The same sample-folder fallback as in ReadEncodeParameters, taken only when
+                    // the output file's folder is missing; the file itself may not exist yet.
                     m_OptimalLocationsFile = Application.StartupPath + "\\Samples\\Data\\Environmental monitoring network\\" + Path.GetFileName(m_OptimalLocationsFile);
                 }
             }

@@ -108,6 +108,7 @@ namespace ZENRATOR.OptimalMonitoringNetwork
             {
                 nPath.Text = dlg.FileName;
             }
+            dlg.Dispose();
         }
 
         private void btnCandidate_Click(object sender, EventArgs e)

@@ -79,6 +79,7 @@ namespace ZENRATOR.OptimalMonitoringNetwork
             {
                 txtPath.Text = dlg.FileName;
             }
+            dlg.Dispose();
         }
 
         public override AiAlgorithmSettings AlgorithmSettings

@@ -294,7 +294,8 @@ namespace ZENRATOR.Tool
         /// <summary>
         /// Thread body for one optimisation run. The steps go initialize, execute, write the
         /// optimal result, refresh the map, then exit. If any step fails, Exit is still called
-        /// before the method returns early.
+        /// before the method returns early; an exception is written to the output. Either way the
+        /// progress bar is hidden and the tracker set free.
         /// </summary>
         private void StartTask(object nByGeneration)
         {
@@ -405,9 +406,19 @@ namespace ZENRATOR.Tool
 
                 this.m_TrackCancel.TaskStatus = TaskStatus.Free;
             }
-            catch
+            catch (Exception ex)
             {
                 this.m_TaksStatus = TaskStatus.Free;
+                System.Console.WriteLine(System.DateTime.Now.ToLongTimeString() + " " + TextString.executefaild + ex.Message);
+            }
+            finally
+            {
+                // Whatever way the run ended, the bar goes and the tracker is free again.
+                if (this.m_Host != null && this.m_Host.ProgressBar != null)
+                {
+                    this.m_Host.ProgressBar.Visible = false;
+                }
+                this.m_TrackCancel.TaskStatus = TaskStatus.Free;
             }
         }
 

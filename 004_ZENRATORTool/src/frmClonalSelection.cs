@@ -330,13 +330,13 @@ namespace ZENRATOR.Tool
             DialogResult pRes = pSaveFileDlg.ShowDialog();
             if (pRes == System.Windows.Forms.DialogResult.OK && pSaveFileDlg.FileName != "")
             {
-                // Any existing file is deleted before saving. If the delete fails, nothing is
-                // saved and the user is told the file exists.
+                // An existing file must be writable; it is replaced only once the new set-up is
+                // made. If it is not, nothing is saved and the user is told the file exists.
                 if (System.IO.File.Exists(pSaveFileDlg.FileName))
                 {
                     try
                     {
-                        System.IO.File.Delete(pSaveFileDlg.FileName);
+                        System.IO.File.Open(pSaveFileDlg.FileName, System.IO.FileMode.Open, System.IO.FileAccess.ReadWrite).Dispose();
                     }
                     catch
                     {
@@ -548,6 +548,8 @@ namespace ZENRATOR.Tool
             // the same OK path.
             m_ExecutedByGeneration = true;
             btnOK_Click(sender, e);
+            // A refused start leaves the flag clear for a later plain Solve.
+            m_ExecutedByGeneration = DialogResult == DialogResult.OK;
         }
         #endregion
     }

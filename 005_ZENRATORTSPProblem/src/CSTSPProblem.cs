@@ -103,7 +103,8 @@ namespace ZENRATOR.TSPProblem
         /// <returns></returns>
         public bool Initialization(ref string nErrorStr)
         {
-            // Loading is cached; setting CityFile clears the flag so the next call reloads.
+            // Loading is cached; setting CityFile or reading the encode settings clears the flag so
+            // the next call reloads.
             if (m_ProblemInitialized)
             {
                 return true;
@@ -121,6 +122,7 @@ namespace ZENRATOR.TSPProblem
             if (pPointFeatureSet.FeatureType != FeatureType.Point)
             {
                 nErrorStr = "You should select a point file！";
+                pPointFeatureSet.Close();
                 return false;
             }
            
@@ -511,7 +513,10 @@ namespace ZENRATOR.TSPProblem
             {
                 // Makes sure the path file is an empty line shapefile with FromCity and ToCity
                 // fields before segments are appended.
-                CheckResultFile();
+                if (!CheckResultFile())
+                {
+                    return false;
+                }
                 ShapefileDataProvider tPolylineFeatureSet = new ShapefileDataProvider();
                 IFeatureSet tTSPRouteLine = (IFeatureSet)tPolylineFeatureSet.Open(m_PathFile);
                 List<int> tTSPTour = (List<int>)BestAntibody[0].Genes;
@@ -560,17 +565,18 @@ namespace ZENRATOR.TSPProblem
                     }
                     tTSPRouteLine.Save();
                 }
+                tTSPRouteLine.Close();
             }
             return true;
         }
         /// <summary>
         /// 检查文件格式是否正确
         /// </summary>
-        private void CheckResultFile()
+        private bool CheckResultFile()
         {
             // Creates the file when no path file exists, deletes and recreates it when it is not a
             // line shapefile or lacks FromCity or ToCity, and otherwise empties it in place. Any
-            // exception is swallowed here.
+            // exception returns false.
             try
             {
                 DotSpatial.Data.IFeatureSet tPolylineFeatureSet = null;
@@ -595,15 +601,17 @@ namespace ZENRATOR.TSPProblem
                         //删除
                         try
                         {
+                            pPointFeatureSet.Close();
                             File.Delete(m_PathFile);
                             tPolylineFeatureSet = new FeatureSet(FeatureType.Line);
                             tPolylineFeatureSet.DataTable.Columns.Add("FromCity", typeof(string));
                             tPolylineFeatureSet.DataTable.Columns.Add("ToCity", typeof(string));
                             tPolylineFeatureSet.SaveAs(m_PathFile, true);
+                            tPolylineFeatureSet.Close();
                         }
                         catch
                         {
-                            return;
+                            return false;
                         }
                     }
                     else
@@ -623,6 +631,7 @@ namespace ZENRATOR.TSPProblem
                         tPolylineFeatureSet.DataTable.Clear();
                         tPolylineFeatureSet.DataTable.AcceptChanges();
                         tPolylineFeatureSet.Save();
+                        tPolylineFeatureSet.Close();
                     }
                 }
                 else
@@ -631,11 +640,14 @@ namespace ZENRATOR.TSPProblem
                     tPolylineFeatureSet.DataTable.Columns.Add("FromCity", typeof(string));
                     tPolylineFeatureSet.DataTable.Columns.Add("ToCity", typeof(string));
                     tPolylineFeatureSet.SaveAs(m_PathFile, true);
+                    tPolylineFeatureSet.Close();
                 }
             }
             catch
             {
+                return false;
             }
+            return true;
         }
         /// <summary>
         /// 用户自定义算子
@@ -682,6 +694,7 @@ namespace ZENRATOR.TSPProblem
                 // false return.
                 XmlElement nCityFileNode = (XmlElement)nEncodeNode.SelectSingleNode("./CityFile");
                 this.m_CityFile = nCityFileNode.GetAttribute("FileName");
+                m_ProblemInitialized = false;
                 // When the stored path does not exist, the same file name is used under
                 // Samples\Data\TSPData in the application folder. That fallback is not checked
                 // here, so a missing file surfaces in Initialization.

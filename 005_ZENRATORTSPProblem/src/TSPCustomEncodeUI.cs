@@ -80,6 +80,7 @@ namespace ZENRATOR.TSPProblem
             {
                 txtPath.Text = dlg.FileName;
             }
+            dlg.Dispose();
         }
 
         public override AiAlgorithmSettings AlgorithmSettings

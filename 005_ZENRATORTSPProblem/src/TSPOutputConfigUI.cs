@@ -136,6 +136,7 @@ namespace ZENRATOR.TSPProblem
                 txtPath.Text = dlg.FileName;
                 txtPath.Focus();
             }
+            dlg.Dispose();
         }
         public override AiAlgorithmSettings AlgorithmSettings
         {

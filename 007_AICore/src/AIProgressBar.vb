@@ -20,10 +20,12 @@ Public Class AIProgressBar
   End Sub
 
   ''' <summary>
-  ''' Only the top is clamped; a value below Minimum is passed to Value unchanged.
+  ''' The value is clamped to the range from Minimum to Maximum.
   ''' </summary>
   Public Sub SetValue(ByVal nValue As Integer) Implements IProgressor.SetValue
-    If nValue < Me.Maximum Then
+    If nValue < Me.Minimum Then
+      Me.Value = Me.Minimum
+    ElseIf nValue < Me.Maximum Then
       Me.Value = nValue
     Else
       Me.Value = Me.Maximum

@@ -245,7 +245,7 @@ Public MustInherit Class AiAlgorithmSettings
                 ' A Nothing result clears m_Problem, so no problem stays from an earlier load.
                 Dim AIProblemObj = Me.m_PluginHelper.LoadLibrary(nProblemLibFullName, Me.m_ProblemClass)
                 If AIProblemObj Is Nothing Then
-                    nErrorStr &= TextString.ErrorInvalidateProblemPlugin & nErrorStr
+                    nErrorStr = TextString.ErrorInvalidateProblemPlugin & nErrorStr
                     Me.m_Problem = Nothing
 
                     Return False
@@ -515,12 +515,13 @@ NextNode:
     End Function
 
     ''' <summary>
-    ''' The existing file is deleted before the XML is generated. If generation returns Nothing,
-    ''' no file remains. A failed delete is shown in a message box and nErrorStr is not set.
+    ''' The XML is generated before the existing file is deleted. If generation returns Nothing,
+    ''' the old file stays. A failed delete is shown in a message box and nErrorStr is not set.
     ''' </summary>
     Public Function Save(nSettingFile As String, ByRef nErrorStr As String) As Boolean
         Try
-            If System.IO.File.Exists(nSettingFile) = True Then
+            Dim nConfgxmlDoc As XmlDocument = Me.GenerateConfigureXml(nErrorStr)
+            If Not nConfgxmlDoc Is Nothing AndAlso System.IO.File.Exists(nSettingFile) = True Then
                 Try
                     System.IO.File.Delete(nSettingFile)
                 Catch ex As Exception
@@ -529,7 +530,6 @@ NextNode:
                 End Try
             End If
 
-            Dim nConfgxmlDoc As XmlDocument = Me.GenerateConfigureXml(nErrorStr)
             If Not nConfgxmlDoc Is Nothing Then
                 nConfgxmlDoc.Save(nSettingFile)
                 Return True

@@ -175,7 +175,7 @@ Public Class AiSOToolsTree
             If curNode Is Nothing OrElse curNode.ImageIndex <= 1 OrElse curNode.Tag Is Nothing Then Exit Sub
 
             Dim xSOTool As ISOTool
-            xSOTool = TryCast(Me.SelectedNode.Tag, ISOTool)
+            xSOTool = TryCast(curNode.Tag, ISOTool)
             xSOTool.StartISOTool(m_Host)
         Catch
         End Try

@@ -114,6 +114,34 @@ Public Class ParameterGridTests
     End Sub
 End Class
 
+Public Class ControlTests
+    <Fact>
+    Public Sub ProgressBarKeepsValuesInItsRange()
+        Dim bar As New AIProgressBar()
+        bar.MinValue = 10
+        bar.SetValue(5)
+        Assert.Equal(10, bar.Value)
+        bar.SetValue(500)
+        Assert.Equal(100, bar.Value)
+    End Sub
+
+    <Fact>
+    Public Sub SliderKeepsItsSelectionBelowTheTabsAndPaintsMoreTabs()
+        Using window As New Form()
+            Dim slider As New AI.Core.Controls.Slider()
+            window.Controls.Add(slider)
+            window.Show()
+            slider.Tabs = New String() {"A", "B", "C"}
+            slider.Selected = 1
+            Dim mouseDown As Reflection.MethodInfo = GetType(Control).GetMethod("OnMouseDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+            mouseDown.Invoke(slider, New Object() {New MouseEventArgs(MouseButtons.Left, 1, 5, 3 * slider.TabHeight + 5, 0)})
+            Assert.Equal(1, slider.Selected)
+            slider.Tabs = "0 1 2 3 4 5 6 7 8 9".Split(" "c)
+            slider.PaintMe()
+        End Using
+    End Sub
+End Class
+
 Public Class MainWindowTests
     <Fact>
     Public Sub MainWindowJoinsItsControlsInTheHost()

@@ -80,10 +80,10 @@ namespace ZENRATOR.Tests
             var rules = new List<Action<CSTerminateCondition>>
             {
                 c => { c.UseAffinityLimit = true; c.MaxAffinity = 1; },
-                c => { c.MaxGeneration = 50; c.UseStallGeneration = true; c.StallGeneration = 3; },
+                c => { c.MaxGeneration = 50; c.UseStallGeneration = true; c.StallGeneration = 3; c.AffinityTolerance = 10000; },
                 c => { c.MaxGeneration = 50; c.UseTimelimit = true; c.MaxExecuteTime = 0; },
             };
-            foreach (int[] expected in new[] { new[] { 1 }, new[] { 1, 2, 3 }, new[] { 1 } })
+            foreach (int[] expected in new[] { new[] { 1 }, new[] { 1, 2, 3, 4 }, new[] { 1 } })
             {
                 m_Events.Clear();
                 Assert.True(Run(App(rules[0]), out string message), message);

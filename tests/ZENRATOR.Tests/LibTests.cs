@@ -1,4 +1,6 @@
+using System;
 using System.Collections;
+using System.Collections.Generic;
 using System.IO;
 using System.Linq;
 using System.Xml;
@@ -37,9 +39,16 @@ namespace ZENRATOR.Tests
             CSTerminateCondition affinity = new CSTerminateCondition { UseAffinityLimit = true, MaxAffinity = 5.5 };
             Assert.False(affinity.Terminate(1, 5.4));
             Assert.True(affinity.Terminate(2, 5.5));
-            CSTerminateCondition stall = new CSTerminateCondition { UseStallGeneration = true, StallGeneration = 2 };
+            CSTerminateCondition stall = new CSTerminateCondition { UseStallGeneration = true, StallGeneration = 2, AffinityTolerance = 0.5 };
             Assert.False(stall.Terminate(1, 1));
-            Assert.True(stall.Terminate(2, 1));
+            Assert.False(stall.Terminate(2, 2));
+            Assert.False(stall.Terminate(3, 3));
+            Assert.False(stall.Terminate(4, 3.2));
+            Assert.True(stall.Terminate(5, 3.3));
+            // A new run starts with a history of its own.
+            Assert.False(stall.Terminate(1, 0));
+            Assert.False(stall.Terminate(2, 0));
+            Assert.True(stall.Terminate(3, 0));
         }
     }
 
@@ -91,6 +100,20 @@ namespace ZENRATOR.Tests
         }
 
         [Fact]
+        public void MutationRatesOfEqualAffinitiesAreTheBestsRate()
+        {
+            RateRecordingTsp problem = new RateRecordingTsp { CityFile = Data.Tsp(Data.Folder()).CityFile };
+            CSPopulation population = Data.Population(problem);
+            Run(new SelectionOperator(), population);
+            Run(new CloneOperator(), population);
+            population.NewAntibodies.ForEach(ab => ab.Affinity = 1);
+            Assert.True(Run(new MutationOperator(), population));
+            Assert.True(Run(new MutationOperator(), population, "AdaptiveMutation"));
+            // Generation 0: the adaptive rate is the default one.
+            Assert.Equal(Enumerable.Repeat(Math.Exp(-2), 8), problem.Rates);
+        }
+
+        [Fact]
         public void CustomStepRunsTheProblemsChosenOperator()
         {
             CSPopulation population = Data.Population(Data.Tsp(Data.Folder()));
@@ -133,6 +156,18 @@ namespace ZENRATOR.Tests
         }
     }
 
+    /// <summary>A TSP that keeps the mutation rates it is given.</summary>
+    public class RateRecordingTsp : CSTSPProblem, IOptimizationProblem
+    {
+        public readonly List<double> Rates = new List<double>();
+
+        public new bool MutateAb(ref Antibody ab, double rate)
+        {
+            Rates.Add(rate);
+            return true;
+        }
+    }
+
     public class SettingsTests
     {
         private static string Save(out string dir)
@@ -161,6 +196,18 @@ namespace ZENRATOR.Tests
             settings = new CSAlgorithmSettings();
             message = "";
             return settings.Load(file, "AIS.ZENRATOR", ref message);
+        }
+
+        [Fact]
+        public void ASetupThatCannotBeWrittenKeepsTheOldFile()
+        {
+            string file = Save(out string dir);
+            string before = File.ReadAllText(file);
+            CSAlgorithmSettings settings = Data.Settings(Data.Tsp(dir));
+            settings.OperateSteps.Add(new AiStepInfo { Caption = "Mine" });
+            string message = "";
+            Assert.False(settings.Save(file, ref message));
+            Assert.Equal(before, File.ReadAllText(file));
         }
 
         [Fact]

@@ -176,6 +176,24 @@ namespace ZENRATOR.Tests
         }
 
         [Fact]
+        public void ChangedOrLoadedFilesAreReadAgain()
+        {
+            string dir = Data.Folder();
+            CSOMNProblem problem = Problem(dir);
+            XmlElement encode = new XmlDocument().CreateElement("Encode");
+            string message = "";
+            problem.WriteEncodeParameters(encode, ref message);
+            // Three candidates: the nearest other station is 2, 1 and 2 away.
+            problem.CandidateStationFile = Data.Points(dir, "three", 0, 0, 1, 0, 2, 0);
+            Assert.True(problem.Initialization(ref message));
+            Antibody ab = Stations(2);
+            Assert.Equal(5 / 3.0, problem.EvaluateAb(ref ab), 9);
+            Assert.True(problem.ReadEncodeParameters(encode, ref message) && problem.Initialization(ref message));
+            problem.EvaluateAb(ref ab);
+            Assert.Equal(1.6, ab.ObjectiveValues[0], 9);
+        }
+
+        [Fact]
         public void ResultHoldsTheChosenCandidatesAndAWrongFileIsRebuilt()
         {
             string dir = Data.Folder();
@@ -202,7 +220,6 @@ namespace ZENRATOR.Tests
             XmlElement output = doc.CreateElement("Output");
             problem.WriteEncodeParameters(encode, ref message);
             problem.WriteOutputParameters(output, ref message);
-            File.WriteAllText(problem.OptimalLocationsFile, "");
             CSOMNProblem loaded = new CSOMNProblem();
             Assert.True(loaded.ReadEncodeParameters(encode, ref message) && loaded.ReadOutputParameters(output, ref message));
             Assert.Equal(new object[] { problem.CandidateStationFile, problem.ExistingStationFile, 2, problem.OptimalLocationsFile },
@@ -215,6 +232,7 @@ namespace ZENRATOR.Tests
                 Tuple.Create<Action<CSOMNProblem>, string>(p => p.CandidateStationFile = Data.Points(dir, "two", 0, 0, 1, 1), "grater than 2"),
                 Tuple.Create<Action<CSOMNProblem>, string>(p => p.OptimalLocationsFile = "", "Optimal Locations"),
                 Tuple.Create<Action<CSOMNProblem>, string>(p => p.NewStationCount = 0, "new stations"),
+                Tuple.Create<Action<CSOMNProblem>, string>(p => p.NewStationCount = 5, "less than the number of candidate"),
             };
             foreach (var fault in faults)
             {

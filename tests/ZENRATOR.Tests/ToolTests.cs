@@ -72,6 +72,57 @@ namespace ZENRATOR.Tests
         }
 
         [Fact]
+        public void PlainSolveAfterARefusedStepByStepStartIsNotStepByStep()
+        {
+            CSAlgorithmSettings settings = Data.Settings(Data.Tsp(Data.Folder()));
+            ZENRATOR.TSPProblem.CSTSPProblem problem = (ZENRATOR.TSPProblem.CSTSPProblem)settings.SpatialOptimizationProblem;
+            string route = problem.TSPPathFile;
+            problem.TSPPathFile = "";
+            using (frmClonalSelection wizard = new frmClonalSelection { Settings = settings })
+            {
+                wizard.RefreshControlsState();
+                Timer timer = Answer(form => form.Close());
+                Press(wizard, "btnSolvingByGene_Click");
+                problem.TSPPathFile = route;
+                Press(wizard, "btnOK_Click");
+                timer.Stop();
+                Assert.Equal(DialogResult.OK, wizard.DialogResult);
+                Assert.False(wizard.ExecutedByGeneration);
+            }
+        }
+
+        [Fact]
+        public void PopulationPageShowsTheMemorySizeOfALargePopulation()
+        {
+            CSAlgorithmSettings settings = Data.Settings(Data.Tsp(Data.Folder()));
+            settings.PopulationSize = 64;
+            CSStep4 page = new CSStep4 { AlgorithmSettings = settings };
+            page.RefreshControlState();
+            Find<NumericUpDown>(page, "updPopSize").Value = 10000;
+            Assert.Equal(1500, Find<NumericUpDown>(page, "updMemorySize").Value);
+        }
+
+        [Fact]
+        public void AddedStepTakesTheFirstCustomOperatorWhenSelected()
+        {
+            CSAlgorithmSettings settings = Data.Settings(Data.Tsp(Data.Folder()));
+            AiStepInfo added = new AiStepInfo { Caption = "Mine", Description = "My step", OperatorType = OperatorType.Custom };
+            settings.OperateSteps.Insert(1, added);
+            using (Form window = new Form())
+            {
+                CSStep5 page = new CSStep5 { AlgorithmSettings = settings };
+                window.Controls.Add(page);
+                window.Show();
+                page.RefreshControlState();
+                TreeView steps = Find<TreeView>(page, "lstSteps");
+                steps.SelectedNode = steps.Nodes[1];
+                Assert.Equal("My step", Find<RichTextBox>(page, "txtStepDes").Text);
+                Assert.IsType<ZENRATOR.Operator.CustomOperator>(added.OperatorInfo);
+                Assert.Equal(added.OperatorInfo.Caption, Find<ComboBox>(page, "cmbClassName").Text);
+            }
+        }
+
+        [Fact]
         public void AlgorithmPageFillsTheSixDefaultStepsFromTheOperatorPlugins()
         {
             CSAlgorithmSettings settings = Data.Settings(Data.Tsp(Data.Folder()));
@@ -138,6 +189,11 @@ namespace ZENRATOR.Tests
             string error = "";
             Assert.True(wizard.Settings.Load(cfg, "AIS.ZENRATOR", ref error), error);
             wizard.RefreshControlsState();
+            Press(wizard, button);
+        }
+
+        private static void Press(frmClonalSelection wizard, string button)
+        {
             typeof(frmClonalSelection).GetMethod(button, BindingFlags.NonPublic | BindingFlags.Instance).Invoke(wizard, new object[] { null, EventArgs.Empty });
         }
 
@@ -184,6 +240,31 @@ namespace ZENRATOR.Tests
         }
 
         [Fact]
+        public void RunThatThrowsIsReportedAndFreesTheTool()
+        {
+            string dir = Data.Folder();
+            string cfg = SavedSetup(dir);
+            using (Form window = new Form())
+            {
+                AiHost host = Host(window);
+                PluginClonalSelection tool = new PluginClonalSelection { Host = host };
+                Timer timer = Answer(form =>
+                {
+                    LoadAndPress((frmClonalSelection)form, cfg, "btnOK_Click");
+                    File.WriteAllText(Path.Combine(dir, "cities.shp"), "not a shapefile");
+                });
+                Assert.True(tool.StartISOTool(host));
+                timer.Stop();
+
+                RichTextBox output = ((ConsoleRichTextBoxWriter)host.ConsoleOutput).TextBox;
+                WaitFor(() => host.TrackCancel.TaskStatus == TaskStatus.Free && !host.ProgressBar.Visible);
+                Assert.Contains("Execution failed", output.Text);
+                Assert.False(host.ProgressBar.Visible);
+                Assert.Equal(TaskStatus.Free, host.TrackCancel.TaskStatus);
+            }
+        }
+
+        [Fact]
         public void TreeRefusesASecondStartUntilTheRunEnds()
         {
             string cfg = SavedSetup(Data.Folder());
@@ -193,9 +274,11 @@ namespace ZENRATOR.Tests
                 AiSOToolsTree tree = (AiSOToolsTree)host.SOTools;
                 tree.SOToolsDir = Path.GetDirectoryName(typeof(PluginClonalSelection).Assembly.Location);
                 tree.LoadSOTools();
-                tree.SelectedNode = tree.Nodes[0].Nodes[0];
+                // The category is selected; the double-click is on the tool's row.
+                tree.SelectedNode = tree.Nodes[0];
+                TreeNode toolNode = tree.Nodes[0].Nodes[0];
                 MethodInfo doubleClick = typeof(Control).GetMethod("OnMouseDoubleClick", BindingFlags.NonPublic | BindingFlags.Instance);
-                MouseEventArgs onTool = new MouseEventArgs(MouseButtons.Left, 2, tree.SelectedNode.Bounds.X + 2, tree.SelectedNode.Bounds.Y + 2, 0);
+                MouseEventArgs onTool = new MouseEventArgs(MouseButtons.Left, 2, toolNode.Bounds.X + 2, toolNode.Bounds.Y + 2, 0);
                 List<string> opened = new List<string>();
                 // The first wizard solves step by step; any later window is recorded and closed.
                 Timer timer = Answer(form =>

@@ -66,7 +66,7 @@ namespace ZENRATOR.Tool.Steps
         private void ShowEvaluationParametersInfo()
         {
             this.txtEncode.Text = "";
-            if (this.AlgorithmSettings.SpatialOptimizationProblem != null)
+            if (this.AlgorithmSettings != null && this.AlgorithmSettings.SpatialOptimizationProblem != null)
             {
                 XmlDocument xmlDoc = new XmlDocument();
                 xmlDoc.CreateXmlDeclaration("1.0", "utf-8", "yes");

@@ -31,7 +31,8 @@ namespace ZENRATOR.Tool.Steps
             System.ComponentModel.ComponentResourceManager resources = new System.ComponentModel.ComponentResourceManager(typeof(CSStep5));
             this.groupBox1 = new System.Windows.Forms.GroupBox();
             this.lstSteps = new System.Windows.Forms.TreeView();
-            this.imageList1 = new System.Windows.Forms.ImageList();
+            this.components = new System.ComponentModel.Container();
+            this.imageList1 = new System.Windows.Forms.ImageList(this.components);
             this.txtStepDes = new System.Windows.Forms.RichTextBox();
             this.btnDown = new System.Windows.Forms.Button();
             this.btnUp = new System.Windows.Forms.Button();

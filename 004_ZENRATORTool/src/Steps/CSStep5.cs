@@ -99,28 +99,27 @@ namespace ZENRATOR.Tool.Steps
                                 switch (rtnOperator.OperatorType)
                                 {
                                     case OperatorType.Selection:
-                                        // Operators are keyed by "Library.Name". A second operator
-                                        // with the same key makes Add throw, and the catch below
-                                        // then ends loading for every remaining file.
-                                        m_SelectionOperators.Add(rtnOperator.Library + "." + rtnOperator.Name, rtnOperator);
+                                        // Operators are keyed by "Library.Name"; a second operator
+                                        // with the same key takes the first one's place.
+                                        m_SelectionOperators[rtnOperator.Library + "." + rtnOperator.Name] = rtnOperator;
                                         break;
                                     case OperatorType.Cloning:
-                                        m_CloneOperators.Add(rtnOperator.Library + "." + rtnOperator.Name, rtnOperator);
+                                        m_CloneOperators[rtnOperator.Library + "." + rtnOperator.Name] = rtnOperator;
                                         break;
                                     case OperatorType.Mutation:
-                                        m_MutationOperators.Add(rtnOperator.Library + "." + rtnOperator.Name, rtnOperator);
+                                        m_MutationOperators[rtnOperator.Library + "." + rtnOperator.Name] = rtnOperator;
                                         break;
                                     case OperatorType.Evaluation:
-                                        m_EvaluationOperators.Add(rtnOperator.Library + "." + rtnOperator.Name, rtnOperator);
+                                        m_EvaluationOperators[rtnOperator.Library + "." + rtnOperator.Name] = rtnOperator;
                                         break;
                                     case OperatorType.ReSelection:
-                                        m_ReSelectOperators.Add(rtnOperator.Library + "." + rtnOperator.Name, rtnOperator);
+                                        m_ReSelectOperators[rtnOperator.Library + "." + rtnOperator.Name] = rtnOperator;
                                         break;
                                     case OperatorType.PopulationRegeneration:
-                                        m_PopulationRegenerationOperators.Add(rtnOperator.Library + "." + rtnOperator.Name, rtnOperator);
+                                        m_PopulationRegenerationOperators[rtnOperator.Library + "." + rtnOperator.Name] = rtnOperator;
                                         break;
                                     case OperatorType.Custom:
-                                        m_CustomOperators.Add(rtnOperator.Library + "." + rtnOperator.Name, rtnOperator);
+                                        m_CustomOperators[rtnOperator.Library + "." + rtnOperator.Name] = rtnOperator;
                                         break;
                                 }
                             }
@@ -460,7 +459,8 @@ namespace ZENRATOR.Tool.Steps
                     }
 
                     #region FindOperator
-                    int _MethodIndex = Find_OperatorIndex(_Operators, step.OperatorInfo.Library, step.OperatorInfo.Name);
+                    // A step just added has no operator yet and falls back below.
+                    int _MethodIndex = Find_OperatorIndex(_Operators, step.OperatorInfo?.Library, step.OperatorInfo?.Name);
                     if (_MethodIndex > -1)
                     {
                         // Setting SelectedIndex raises cmbClassName_SelectedIndexChanged, which
@@ -469,7 +469,7 @@ namespace ZENRATOR.Tool.Steps
                     }
                     else
                     {
-                        _MethodIndex = Find_OperatorIndex(m_CurLoadedProblemOperators, step.OperatorInfo.Library, step.OperatorInfo.Name);
+                        _MethodIndex = Find_OperatorIndex(m_CurLoadedProblemOperators, step.OperatorInfo?.Library, step.OperatorInfo?.Name);
                         if (_MethodIndex > -1)
                         {
                             // The class combo lists the plugin operators first and the problem's
@@ -482,9 +482,13 @@ namespace ZENRATOR.Tool.Steps
                         else
                         {
                             // When the saved operator is in neither list, the step falls back to
-                            // the first plugin operator of its type. That is null if no plugin of
-                            // the type was loaded.
+                            // the first plugin operator of its type, shown as chosen. That is null
+                            // if no plugin of the type was loaded.
                             step.OperatorInfo = Get_Operator(_Operators, 0);
+                            if (step.OperatorInfo != null)
+                            {
+                                this.cmbClassName.SelectedIndex = 0;
+                            }
                         }
                     }
                     #endregion
@@ -844,7 +848,7 @@ namespace ZENRATOR.Tool.Steps
             {
                 AiStepInfo step = (AiStepInfo)this.lstSteps.SelectedNode.Tag;
                 IOperator tmIOperator = step.OperatorInfo;
-                if (tmIOperator.UseCustomAntibodyOperator)
+                if (tmIOperator != null && tmIOperator.UseCustomAntibodyOperator)
                 {
                     AiFuntionInfo tmAiFuntionInfo = null;
                     // "<Null>" is the first entry added in RefreshControlState. Choosing it

@@ -73,10 +73,17 @@ namespace ZENRATOR.Tool.Steps
                     foreach (DictionaryEntry de in ops)
                     {
                         AiMOProcessor op = (AiMOProcessor)de.Value;
-                        op.InitialParameters(AlgorithmSettings.SpatialOptimizationProblem);
-                        // Keys are Library.Name. Hashtable.Add throws on a duplicate, and the
-                        // catch then stops the scan, so later processors and files are not listed.
-                        m_MOOperators.Add(op.Library + "." + op.Name, op);
+                        // A processor that fails to initialise is left out; the scan goes on.
+                        try
+                        {
+                            op.InitialParameters(AlgorithmSettings.SpatialOptimizationProblem);
+                        }
+                        catch
+                        {
+                            continue;
+                        }
+                        // Keys are Library.Name; a duplicate takes the first one's place.
+                        m_MOOperators[op.Library + "." + op.Name] = op;
                         TreeNode tn = new TreeNode();
                         tn.Name = op.Name;
                         tn.Text = op.Caption;
@@ -163,12 +170,13 @@ namespace ZENRATOR.Tool.Steps
                         tn.ImageIndex = 1;
                         tn.StateImageIndex = 1;
                     }
-                    if (this.twFunction.Nodes.Count > 0 && this.twFunction.SelectedNode != null)
+                    // The processor's own function (one loaded with a set-up) is shown as chosen,
+                    // else the first one.
+                    this.twFunction.SelectedNode = this.twFunction.Nodes[op.MethodName];
+                    if (this.twFunction.Nodes.Count > 0 && this.twFunction.SelectedNode == null)
                     {
                         this.twFunction.SelectedNode = this.twFunction.Nodes[0];
                     }
-                    // The processor's own function (one loaded with a set-up) is shown as chosen.
-                    this.twFunction.SelectedNode = this.twFunction.Nodes[op.MethodName];
                 }
             }
             catch

@@ -334,7 +334,7 @@ namespace ZENRATOR.Tool.Steps
             // 
             resources.ApplyResources(this.updMemorySize, "updMemorySize");
             this.updMemorySize.Maximum = new decimal(new int[] {
-            1000,
+            100000,
             0,
             0,
             0});

@@ -178,9 +178,10 @@ Public Class AiParametersConverter
                 Return [double]
             End If
         ElseIf (Me.m_ValueType Is GetType(Long)) Then
-            isNumber = Integer.TryParse(value.ToString, intValue)
+            Dim longValue As Long
+            isNumber = Long.TryParse(value.ToString, longValue)
             If isNumber Then
-                Return intValue
+                Return longValue
             End If
         End If
 

@@ -50,7 +50,7 @@ Public Class Slider
         If Not MMRUNNING Then Exit Sub
         xOldSelected = mSelected
         mSelected = e.Y \ mTabHeight
-        If mSelected > mTabs.GetUpperBound(0) Then Exit Sub
+        If mSelected > mTabs.GetUpperBound(0) Then mSelected = xOldSelected : Exit Sub
         If mSelected = xOldSelected Then Exit Sub
         RaiseEvent SelectedIndexChanged(mSelected)
         PaintMe()
@@ -66,7 +66,8 @@ Public Class Slider
     End Sub
     Private Sub xSlider_SizeChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.SizeChanged
         ' A new Graphics is needed because one from CreateGraphics keeps the clip it had when it
-        ' was created.
+        ' was created; the old one is released.
+        If GRX0 IsNot Nothing Then GRX0.Dispose()
         GRX0 = Me.CreateGraphics()
     End Sub
 #End Region
@@ -83,6 +84,7 @@ Public Class Slider
         End Get
         Set(ByVal Value As String())
             mTabs = Value
+            Array.Resize(mTabs2, mTabs.GetUpperBound(0) + 1)
         End Set
     End Property
     Public Property Tabs2() As String()
@@ -92,7 +94,7 @@ Public Class Slider
         Set(ByVal Value As String())
             mTabs2 = Value
             ' Padded or cut to the length of Tabs so that PaintMe can index both arrays with one
-            ' counter. Set Tabs before Tabs2, because changing Tabs later does not resize Tabs2.
+            ' counter; setting Tabs resizes it the same way.
             Array.Resize(mTabs2, mTabs.GetUpperBound(0) + 1)
         End Set
     End Property
@@ -136,7 +138,10 @@ Public Class Slider
         Dim xRec As New Rectangle
         Dim FONT2 As Font = Nothing
         FONT2 = New Font(Me.Font.Name, 7, System.Drawing.FontStyle.Regular)
+        Dim xTextBrush As New SolidBrush(Me.ForeColor)
         For xTabCount = 0 To mTabs.GetUpperBound(0)
+            ' Only the last tab's brush is kept, for the space below the last tab.
+            If BRS1 IsNot Nothing Then BRS1.Dispose()
             xPosY = (xTabCount + 1) * mTabHeight + 1
             xRec = New Rectangle(0, xPosY - mTabHeight - 1, Me.Width, mTabHeight + 1)
             If Me.Dock = DockStyle.Right Then
@@ -157,7 +162,7 @@ Public Class Slider
             GRX0.DrawLine(Pens.White, Convert.ToSingle(Me.Width * 0.1), xPosY, Convert.ToSingle(Me.Width - Me.Width * 0.1), xPosY)
             xPosY = xPosY + 1
             GRX0.DrawLine(PEND, Convert.ToInt32(Me.Width * 0.1), xPosY - mTabHeight, Convert.ToInt32(Me.Width - Me.Width * 0.1), xPosY - mTabHeight)
-            GRX0.DrawString(mTabs(xTabCount), Me.Font, New SolidBrush(Me.ForeColor), Convert.ToSingle(Me.Width * 0.2), xPosY - mTabHeight \ 2 - Me.Font.Height \ 2)
+            GRX0.DrawString(mTabs(xTabCount), Me.Font, xTextBrush, Convert.ToSingle(Me.Width * 0.2), xPosY - mTabHeight \ 2 - Me.Font.Height \ 2)
             GRX0.DrawString(mTabs2(xTabCount), FONT2, Brushes.Gray, Convert.ToSingle(Me.Width - Me.Width * 0.3), xPosY - mTabHeight \ 2 - FONT2.Height \ 2)
 
             ' The highlight bar is drawn on the edge on the docked side.
@@ -179,6 +184,8 @@ Public Class Slider
             End If
 
         Next
+        FONT2.Dispose()
+        xTextBrush.Dispose()
         ' Fills the space below the last tab with the last tab's gradient brush.
         xPosY = mTabHeight * (mTabs.GetUpperBound(0) + 1)
         If xPosY >= Me.Height Then Exit Sub

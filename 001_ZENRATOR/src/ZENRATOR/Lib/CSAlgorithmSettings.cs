@@ -87,10 +87,9 @@ namespace ZENRATOR.Lib
                 int mutateNum = 0;
                 int reselectNum = 0;
                 int replaceNum = 0;
-                // Walks every child element of the steps node and casts each one to XmlElement. A
-                // comment or text node among the children therefore throws, and the catch below
-                // reports it.
-                for (XmlElement oe = (XmlElement)nStepsInfoNode.FirstChild; oe != null; oe = (XmlElement)oe.NextSibling)
+                // Walks the child elements of the steps node; comments and text among them are
+                // passed over.
+                foreach (XmlElement oe in nStepsInfoNode.SelectNodes("*"))
                 {
                     // 读操作过程节点信息
                     string stepTypeStr = oe.GetAttribute("StepType");
@@ -114,6 +113,7 @@ namespace ZENRATOR.Lib
                     if (!File.Exists(filePath))
                     {
                         nErrorStr = TextString.ErrorOperatorPluginnotexist;
+                        m_OperateSteps.Clear();
                         return false;
                     }
                     // 加载操作动态运算库
@@ -121,6 +121,7 @@ namespace ZENRATOR.Lib
                     if (libObject == null)
                     {
                         nErrorStr = TextString.ErrorOperatorNotExist;
+                        m_OperateSteps.Clear();
                         return false;
                     }
                     // The loaded class must implement IOperator, otherwise this cast throws and
@@ -145,6 +146,7 @@ namespace ZENRATOR.Lib
                             // 缺少必要动态参数
                             nErrorStr = TextString.Operator + ":" + curOperator.Name + "-"
                                      + TextString.Parameter + ":" + i.Name + "-" + TextString.ErrorNotSet;
+                            m_OperateSteps.Clear();
                             return false;
                         }
                     }
@@ -202,7 +204,7 @@ namespace ZENRATOR.Lib
                     stepInfo.OperatorType = operateType;
                     // 添加操作过程算子
                     infos.Add(stepInfo);
-                    // Stops after the last child, so no cast is attempted on a null sibling.
+                    // Stops after the last child.
                     if (oe == nStepsInfoNode.LastChild)
                     {
                         break;
@@ -255,6 +257,7 @@ namespace ZENRATOR.Lib
                 // Errors here are shown in a message box and nErrorStr is left unchanged, unlike
                 // the explicit failure paths above.
                 MessageBox.Show(ex.Message);
+                m_OperateSteps.Clear();
                 return false;
             }
         }

@@ -105,6 +105,11 @@ namespace ZENRATOR.Lib
         double nCurAff)
     {
       bool bTerminate = false;
+      // A new run starts at generation 1 with an empty history.
+      if (nCurGeneration <= 1)
+      {
+        m_AffValues.Clear();
+      }
       m_AffValues.Add(nCurAff);
       bool bGenTest = false;
       bool bMaxTest = false;
@@ -122,9 +127,10 @@ namespace ZENRATOR.Lib
         bMaxTest = true;
       }
 
-      // Every call adds one value, so this fires once the call count reaches StallGeneration, e.g.
-      // on the 50th call by default.
-      if (m_UseStagnate && (m_AffValues.Count >= m_StagnationGeneration))
+      // Stalled when the affinity rose by no more than the tolerance over the last
+      // StallGeneration generations, e.g. from generation 1 to 51 by default.
+      if (m_UseStagnate && (m_AffValues.Count > m_StagnationGeneration)
+          && (nCurAff - m_AffValues[m_AffValues.Count - 1 - m_StagnationGeneration] <= m_DeltaAff))
       {
         bStagTest = true;
       }
