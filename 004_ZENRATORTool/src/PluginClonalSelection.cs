@@ -392,19 +392,12 @@ namespace ZENRATOR.Tool
 
                 nApp.Exit(ref sMessage);
 
-                // The status is set to Done and then to Free at the end, so a completed run leaves
-                // the tracker free for the next start.
+                // The status is set to Done here and to Free in the finally block, so a completed
+                // run leaves the tracker free for the next start.
                 this.m_TrackCancel.TaskStatus = TaskStatus.Done;
 
                 string sOut1 = System.DateTime.Now.ToLongTimeString() + " finished! " ;
                 System.Console.WriteLine(sOut1);
-
-                if (this.m_Host != null && this.m_Host.ProgressBar != null)
-                {
-                    this.m_Host.ProgressBar.Visible = false;
-                }
-
-                this.m_TrackCancel.TaskStatus = TaskStatus.Free;
             }
             catch (Exception ex)
             {

@@ -204,11 +204,6 @@ namespace ZENRATOR.Lib
                     stepInfo.OperatorType = operateType;
                     // 添加操作过程算子
                     infos.Add(stepInfo);
-                    // Stops after the last child.
-                    if (oe == nStepsInfoNode.LastChild)
-                    {
-                        break;
-                    }
                 }
                 // 控制算法过程必须包含一个Clone、Evaluation、ReSelection、ReClone、ReSelectAb、Replace操作过程
                 if (cloneNum != 1)
