@@ -77,36 +77,33 @@ namespace ZENRATOR.Lib
             {
                 // 清空操作过程列表
                 m_OperateSteps.Clear();
-                // infos refers to the same list as m_OperateSteps, so steps are added straight
-                // into the live list. The clears on the failure paths empty that same list.
-                List<AiStepInfo> infos = m_OperateSteps;
                 // 记录六种算子数
                 int selectAbNum = 0;
                 int cloneNum = 0;
-                int evaulateAbNum = 0;
+                int evaluateAbNum = 0;
                 int mutateNum = 0;
                 int reselectNum = 0;
                 int replaceNum = 0;
                 // Walks the child elements of the steps node; comments and text among them are
                 // passed over.
-                foreach (XmlElement oe in nStepsInfoNode.SelectNodes("*"))
+                foreach (XmlElement stepElement in nStepsInfoNode.SelectNodes("*"))
                 {
                     // 读操作过程节点信息
-                    string stepTypeStr = oe.GetAttribute("StepType");
-                    string nameStr = oe.GetAttribute("Name");
-                    string caption = oe.GetAttribute("Caption");
-                    string comment = oe.GetAttribute("Description");
-                    string orderStr = oe.GetAttribute("Order");
-                    string libName = oe.GetAttribute("Library");
-                    string className = oe.GetAttribute("Class");
-                    string functionName = oe.GetAttribute("Function");
+                    string stepTypeStr = stepElement.GetAttribute("StepType");
+                    string nameStr = stepElement.GetAttribute("Name");
+                    string caption = stepElement.GetAttribute("Caption");
+                    string comment = stepElement.GetAttribute("Description");
+                    string orderStr = stepElement.GetAttribute("Order");
+                    string libName = stepElement.GetAttribute("Library");
+                    string className = stepElement.GetAttribute("Class");
+                    string functionName = stepElement.GetAttribute("Function");
 
                     // 是否使用自定义算子
-                    bool isCustom = oe.HasAttribute("CustomOperator");
+                    bool isCustom = stepElement.HasAttribute("CustomOperator");
                     string customName = "";
                     if (isCustom)
                     {
-                        customName = oe.GetAttribute("CustomOperator");
+                        customName = stepElement.GetAttribute("CustomOperator");
                     }
                     // 读取算子动态库库
                     string filePath = this.OperatorFolder + libName + ".dll";
@@ -136,16 +133,14 @@ namespace ZENRATOR.Lib
                         }
                     }
                     // 读取动态库参数设置值
-                    Hashtable hashtable = curOperator.Get_Parameters(functionName);
-                    foreach (System.Collections.DictionaryEntry de in hashtable)
+                    foreach (DictionaryEntry de in curOperator.Get_Parameters(functionName))
                     {
-                        AiParameter i = (AiParameter)de.Value;
-                        bool v = this.Get_ParametersSetting(oe, i);
-                        if (!v)
+                        AiParameter parameter = (AiParameter)de.Value;
+                        if (!this.Get_ParametersSetting(stepElement, parameter))
                         {
                             // 缺少必要动态参数
                             nErrorStr = TextString.Operator + ":" + curOperator.Name + "-"
-                                     + TextString.Parameter + ":" + i.Name + "-" + TextString.ErrorNotSet;
+                                     + TextString.Parameter + ":" + parameter.Name + "-" + TextString.ErrorNotSet;
                             m_OperateSteps.Clear();
                             return false;
                         }
@@ -183,7 +178,7 @@ namespace ZENRATOR.Lib
                             mutateNum++;
                             break;
                         case "4":
-                            evaulateAbNum++;
+                            evaluateAbNum++;
                             operateType = OperatorType.Evaluation;
                             break;
                         case "5":
@@ -203,7 +198,7 @@ namespace ZENRATOR.Lib
                     }
                     stepInfo.OperatorType = operateType;
                     // 添加操作过程算子
-                    infos.Add(stepInfo);
+                    m_OperateSteps.Add(stepInfo);
                 }
                 // 控制算法过程必须包含一个Clone、Evaluation、ReSelection、ReClone、ReSelectAb、Replace操作过程
                 if (cloneNum != 1)
@@ -218,7 +213,7 @@ namespace ZENRATOR.Lib
                     this.m_OperateSteps.Clear();
                     return false;
                 }
-                if (evaulateAbNum != 1)
+                if (evaluateAbNum != 1)
                 {
                     nErrorStr = TextString.NotSetEvaluationOperator;
                     this.m_OperateSteps.Clear();
@@ -243,8 +238,6 @@ namespace ZENRATOR.Lib
                     return false;
                 }
 
-                // 赋值
-                m_OperateSteps = infos;
                 return true;
             }
             catch (Exception ex)
@@ -309,7 +302,7 @@ namespace ZENRATOR.Lib
                     nErrorStr = TextString.ErrorCfgFile;
                     return false;
                 }
-                string useMaxGenStr = maxGen.GetAttribute("use");
+                string useStr = maxGen.GetAttribute("use");
                 int maxGenValue = 100;
                 // TryParse writes 0 on failure, so an unparsable value gives MaxGeneration 0, not
                 // the initial 100.
@@ -322,10 +315,10 @@ namespace ZENRATOR.Lib
                     XmlElement maxTime = (XmlElement)nTerminateInfo.SelectSingleNode("./MaxTime");
                     if (maxTime != null)
                     {
-                        useMaxGenStr = maxTime.GetAttribute("use");
+                        useStr = maxTime.GetAttribute("use");
                         // The comparison ignores case, so "true", "True" and "TRUE" all enable the
                         // limit.
-                        if (useMaxGenStr.ToUpper() == "TRUE")
+                        if (useStr.ToUpper() == "TRUE")
                         {
                             condition.UseTimelimit = true;
                         }
@@ -343,8 +336,8 @@ namespace ZENRATOR.Lib
                     XmlElement maxAffinity = (XmlElement)nTerminateInfo.SelectSingleNode("./MaxAffinity");
                     if (maxAffinity != null)
                     {
-                        useMaxGenStr = maxAffinity.GetAttribute("use");
-                        if (useMaxGenStr.ToUpper() == "TRUE")
+                        useStr = maxAffinity.GetAttribute("use");
+                        if (useStr.ToUpper() == "TRUE")
                         {
                             condition.UseAffinityLimit = true;
                         }
@@ -490,17 +483,16 @@ namespace ZENRATOR.Lib
                     fAttribute.Value = process.MethodName;
                     moProcessorNode.Attributes.Append(fAttribute);
                     // 算子参数
-                    Hashtable hashtable = process.Get_Parameters(process.MethodName);
-                    foreach (System.Collections.DictionaryEntry de in hashtable)
+                    foreach (DictionaryEntry de in process.Get_Parameters(process.MethodName))
                     {
-                        AiParameter i = (AiParameter)de.Value;
+                        AiParameter parameter = (AiParameter)de.Value;
                         // write parameter to file
-                        XmlNode node1 = doc.CreateElement(i.Name);
+                        XmlNode node1 = doc.CreateElement(parameter.Name);
                         moProcessorNode.AppendChild(node1);
                         XmlAttribute node2 = doc.CreateAttribute("value");
                         // Every parameter value is written as its ToString() result in the current
                         // culture, so the reader must parse it back the same way.
-                        node2.Value = ((object)i.Value).ToString();
+                        node2.Value = parameter.Value.ToString();
                         node1.Attributes.Append(node2);
                     }
                 }
@@ -602,15 +594,14 @@ namespace ZENRATOR.Lib
                     }
 
                     // 记录算子参数
-                    Hashtable ht = curOperator.Get_Parameters(functionName);
-                    foreach (System.Collections.DictionaryEntry de in ht)
+                    foreach (DictionaryEntry de in curOperator.Get_Parameters(functionName))
                     {
                         AiParameter parameter = (AiParameter)de.Value;
                         // write parameter to file
                         XmlNode node10 = doc.CreateElement(de.Key.ToString());
                         infoNode.AppendChild(node10);
                         XmlAttribute att2 = doc.CreateAttribute("value");
-                        att2.Value = ((object)parameter.Value).ToString();
+                        att2.Value = parameter.Value.ToString();
                         node10.Attributes.Append(att2);
                     }
                 }
@@ -624,15 +615,14 @@ namespace ZENRATOR.Lib
                     AiFuntionInfo info = newFuncs[i];
                     lAttribute.Value = info.Name;
                     operatorNode.Attributes.Append(lAttribute);
-                    Hashtable ht = info.Parameters;
-                    foreach (System.Collections.DictionaryEntry de in ht)
+                    foreach (DictionaryEntry de in info.Parameters)
                     {
                         AiParameter parameter = (AiParameter)de.Value;
                         // write parameter to file
                         XmlNode paraNode = doc.CreateElement(de.Key.ToString());
                         operatorNode.AppendChild(paraNode);
                         XmlAttribute paraAttribute = doc.CreateAttribute("value");
-                        paraAttribute.Value = ((object)parameter.Value).ToString();
+                        paraAttribute.Value = parameter.Value.ToString();
                         paraNode.Attributes.Append(paraAttribute);
                     }
                 }

@@ -323,7 +323,6 @@ namespace ZENRATOR.Lib
             // rest to the ordinary pool. With the descending order this puts the best antibodies
             // in memory.
             m_NewAntibodies.Sort(new AntibodyCompare());
-            int num = 0;
             for (int i = 0; i < m_NewAntibodies.Count; i++)
             {
                 Antibody ab = m_NewAntibodies[i];
@@ -335,7 +334,6 @@ namespace ZENRATOR.Lib
                 {
                     m_Antibodies.Add(ab);
                 }
-                num++;
             }
             m_MemoryAntibodies.Sort(new AntibodyCompare());
             m_Antibodies.Sort(new AntibodyCompare());
