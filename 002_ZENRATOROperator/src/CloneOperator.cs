@@ -122,12 +122,10 @@ namespace ZENRATOR.Operator
             //进行强制变换
             this.m_OperatePopulation = (CSPopulation)nOperatePopulation;    
 
-            AiFuntionInfo SelectedFunctionInfo=null;          
             if(nMethodName.Trim()!="" &&m_FunctionNames.Contains(nMethodName))             
                    m_CurUsedFunctionName = nMethodName;
             else
                    m_CurUsedFunctionName = "DefaultCloneFunction";
-            SelectedFunctionInfo = (AiFuntionInfo)m_FunctionNames[m_CurUsedFunctionName];
            
            
             if (this.m_CurUsedFunctionName == "DefaultCloneFunction")
@@ -201,7 +199,6 @@ namespace ZENRATOR.Operator
                 List<Antibody> Antibodies = CurPopulation.Antibodies;
                 List<Antibody> NewAntibodies = CurPopulation.NewAntibodies;
                 List<int> PerAntibodyMul = new List<int>();
-                int TotalMulAntibody = 0;
                 NewAntibodies.Sort(new AntibodyCompare());
                 // Only the sizes of the memory and current antibody lists scale the clone count.
                 // The new antibodies themselves do not.
@@ -216,7 +213,6 @@ namespace ZENRATOR.Operator
                        // population can round to 0, and then nothing is cloned.
                        int IntResidual = (int)Math.Round(Residual);
                        PerAntibodyMul.Add(IntResidual);
-                       TotalMulAntibody += IntResidual;
                 }
                 int j = 0;
                 int i1 = 0;

@@ -143,8 +143,6 @@ namespace ZENRATOR.Operator
             {
                 m_CurUsedFunctionName = nMethodName;
             }
-            // The fallback above guarantees this lookup hits a registered entry.
-            AiFuntionInfo curAiFunction = (AiFuntionInfo)m_FunctionNames[m_CurUsedFunctionName];//依据函数名获取函数
 
             if (m_CurUsedFunctionName=="DefaultCustomMethod")
             {

@@ -129,9 +129,6 @@ namespace ZENRATOR.Operator
                 m_CurUsedFunctionName = nMethodName;
             }
 
-            // The method is looked up but not otherwise used; only the name decides what runs.
-            AiFuntionInfo curAiFunction = (AiFuntionInfo)m_FunctionNames[m_CurUsedFunctionName];//依据函数名获取函数
-
             if (m_CurUsedFunctionName == "DefaultEvaluationFunction")
             {
                 IOptimizationProblem problemInfo = m_OperatePopulation.ProblemInfo;

@@ -182,11 +182,11 @@ namespace ZENRATOR.Operator
                 double fMin = abs[abs.Count - 1].Affinity;
                 // If every affinity is equal this is zero, and every antibody then counts as the
                 // best.
-                double base_ = fMax - fMin;
+                double affinityRange = fMax - fMin;
                 for (int i = 0; i < abs.Count; i++)
                 {
                     Antibody cur = abs[i];
-                    double uiK = base_ == 0 ? 1 : (cur.Affinity - fMin) / base_;
+                    double uiK = affinityRange == 0 ? 1 : (cur.Affinity - fMin) / affinityRange;
                     // Example: the best antibody gives exp(-2)/(gen+1) ≈ 0.135/(gen+1), the worst
                     // gives 1/(gen+1); at generation 0 the rates are 0.135 and 1.0, at generation
                     // 4 they are 0.027 and 0.2.
@@ -219,11 +219,11 @@ namespace ZENRATOR.Operator
                 double fMin = abs[abs.Count - 1].Affinity;
                 // Equal affinities make this zero, and every antibody then counts as the best,
                 // just as in the adaptive method.
-                double base_ = fMax - fMin;
+                double affinityRange = fMax - fMin;
                 for (int i = 0; i < abs.Count; i++)
                 {
                     Antibody cur = abs[i];
-                    double uiK = base_ == 0 ? 1 : (cur.Affinity - fMin) / base_;
+                    double uiK = affinityRange == 0 ? 1 : (cur.Affinity - fMin) / affinityRange;
                     uiK = Math.Exp(-2 * uiK );
                     problemInfo.MutateAb(ref cur, uiK);
                 }
@@ -286,7 +286,7 @@ namespace ZENRATOR.Operator
 
             string minValue = "0.001";//最小值
             string maxValue = "0.8";//最大值
-            System.Collections.Generic.List<string> domainValues = new System.Collections.Generic.List<string>();
+            List<string> domainValues = new List<string>();
             domainValues.Add(minValue);
             domainValues.Add(maxValue);
             muPara.DomainValues = domainValues;

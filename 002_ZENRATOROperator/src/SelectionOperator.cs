@@ -66,8 +66,8 @@ namespace ZENRATOR.Operator
             {
                 strName = "DefaultSelectionFunction";
             }
-            AiFuntionInfo aff = (AiFuntionInfo)this.m_FunctionNames[strName];
-            return aff.Parameters;
+            AiFuntionInfo function = (AiFuntionInfo)this.m_FunctionNames[strName];
+            return function.Parameters;
         }
         /// <summary>
         /// 是否使用抗体操作方法
@@ -195,31 +195,31 @@ namespace ZENRATOR.Operator
             this.m_FunctionNames.Clear();
 
             //选择克隆因子
-            AiFuntionInfo aff0 = new AiFuntionInfo();
-            aff0.Caption = TextString.DefaultFunction;
-            aff0.Description = TextString.SelectionOperaterDes;
-            aff0.Name = "DefaultSelectionFunction";
-            float dTempD = 0.1f;
-            System.Collections.Hashtable ht0_0 = new System.Collections.Hashtable();
-            AiParameter ap0_0_0 = new AiParameter();
-            string strTempName = "SelectionRatio";
-            ap0_0_0.Caption = TextString.SelectionRatio;
-            ap0_0_0.Description = TextString.SelectionRatioDes;
-            ap0_0_0.Name = strTempName;
-            ap0_0_0.Value = dTempD;
-            ap0_0_0.Type = ParameterType.enumFloat;
-            ap0_0_0.DomainType = enumParasDomain.enumDomainExtent;
+            AiFuntionInfo defaultFunction = new AiFuntionInfo();
+            defaultFunction.Caption = TextString.DefaultFunction;
+            defaultFunction.Description = TextString.SelectionOperaterDes;
+            defaultFunction.Name = "DefaultSelectionFunction";
+            float selectionRatio = 0.1f;
+            System.Collections.Hashtable parameters = new System.Collections.Hashtable();
+            AiParameter ratioParameter = new AiParameter();
+            string ratioName = "SelectionRatio";
+            ratioParameter.Caption = TextString.SelectionRatio;
+            ratioParameter.Description = TextString.SelectionRatioDes;
+            ratioParameter.Name = ratioName;
+            ratioParameter.Value = selectionRatio;
+            ratioParameter.Type = ParameterType.enumFloat;
+            ratioParameter.DomainType = enumParasDomain.enumDomainExtent;
             // The ratio is limited to 0.1 to 1. At 1 the selection size equals the whole
             // population size.
-            String strTempMinVal = "0.1";
-            String strTempMaxVal = "1";
-            System.Collections.Generic.List<String> lsTempDomainValues = new List<String>();
-            lsTempDomainValues.Add(strTempMinVal);
-            lsTempDomainValues.Add(strTempMaxVal);
-            ap0_0_0.DomainValues = lsTempDomainValues;
-            ht0_0.Add(strTempName, ap0_0_0);
-            aff0.Parameters = ht0_0;
-            this.m_FunctionNames.Add(aff0.Name, aff0);
+            String minValue = "0.1";
+            String maxValue = "1";
+            List<String> domainValues = new List<String>();
+            domainValues.Add(minValue);
+            domainValues.Add(maxValue);
+            ratioParameter.DomainValues = domainValues;
+            parameters.Add(ratioName, ratioParameter);
+            defaultFunction.Parameters = parameters;
+            this.m_FunctionNames.Add(defaultFunction.Name, defaultFunction);
         } 
         /// <summary>
         /// 择优策略方式
@@ -231,20 +231,20 @@ namespace ZENRATOR.Operator
             try
             {
                 //获取抽象方法内对象指针
-                AiFuntionInfo aff = (AiFuntionInfo)this.m_FunctionNames[this.m_CurUsedFunctionName];
+                AiFuntionInfo function = (AiFuntionInfo)this.m_FunctionNames[this.m_CurUsedFunctionName];
                 //选择克隆因子
-                AiParameter ap0 = (AiParameter)aff.Parameters["SelectionRatio"];
-                double dSelectionRatio = Convert.ToDouble(ap0.Value.ToString());
+                AiParameter ratioParameter = (AiParameter)function.Parameters["SelectionRatio"];
+                double dSelectionRatio = Convert.ToDouble(ratioParameter.Value.ToString());
                 int nSelectNum = 0;
 
-                CSPopulation cop = this.m_OperatePopulation;
-                List<Antibody> lsMemAntibodies = cop.MemoryAntibodies;
-                List<Antibody> lsCurAntibodies = cop.Antibodies;
-                List<Antibody> lsNewAntibodies = cop.NewAntibodies;
+                CSPopulation population = this.m_OperatePopulation;
+                List<Antibody> lsMemAntibodies = population.MemoryAntibodies;
+                List<Antibody> lsCurAntibodies = population.Antibodies;
+                List<Antibody> lsNewAntibodies = population.NewAntibodies;
                 // Cleared before the size check, so a run that fails or selects nothing leaves
                 // NewAntibodies empty.
                 lsNewAntibodies.Clear();
-                int nPopulationSize = cop.PopulationSize;//父代大小
+                int nPopulationSize = population.PopulationSize;//父代大小
                 // Truncates toward zero, so a ratio of 0.1 with a population size of 25 selects 2,
                 // not 2.5. Any size below 10 at that ratio gives 0, which returns false without
                 // setting nErrorStr.

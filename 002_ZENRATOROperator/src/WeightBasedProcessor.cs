@@ -133,7 +133,7 @@ namespace ZENRATOR.Operator
             {
 
                 AiFuntionInfo curAiFunction = (AiFuntionInfo)m_FunctionNames[m_CurUsedFunctionName];//依据函数名获取函数
-                System.Collections.Hashtable p = curAiFunction.Parameters;
+                System.Collections.Hashtable weights = curAiFunction.Parameters;
 
                 IOptimizationProblem problemInfo =m_OperatePopulation.ProblemInfo;
 
@@ -142,7 +142,7 @@ namespace ZENRATOR.Operator
                 {
                     // Every objective needs a parameter keyed by its Name; one missing gives a
                     // null para, and the resulting exception is turned into a false return.
-                    AiParameter para = (AiParameter)p[problemInfo.Objectives[i].Name];
+                    AiParameter para = (AiParameter)weights[problemInfo.Objectives[i].Name];
                     // Weights are copied into the objectives on every run, so changes to the
                     // parameters apply at the next Execute.
                     problemInfo.Objectives[i].Weight =(float)System.Convert.ToDecimal(para.Value.ToString());
@@ -151,7 +151,6 @@ namespace ZENRATOR.Operator
                 // Statistics must be refreshed before scaling, because each objective's max and
                 // min are read from ObjectiveStatistic by index.
                 m_OperatePopulation.StatisticObjectiveValues();//先统计基于新值的目标函数的最大值与最小值
-                List<Antibody> abs = m_OperatePopulation.NewAntibodies;
                 // The same max and min are used for all three groups, so affinities stay
                 // comparable between new, memory and main antibodies.
                 bool bMOfixedNew = MOFixedWeight(m_OperatePopulation.NewAntibodies, ref nErrorStr);
@@ -191,7 +190,7 @@ namespace ZENRATOR.Operator
                     // Relies on ObjectiveStatistic having one entry per objective, in the same
                     // order.
                     DataStatisticResult result =resultAll[i]; //第i个目标函数对应的最大值与最小值的信息
-                    double taget = result.Maximum - result.Minimum;//一个目标函数的 max-min
+                    double range = result.Maximum - result.Minimum;//一个目标函数的 max-min
                     if (curObjective.IsCostObjecitve)//最小化问题的 规约方法
                     {
                         for (int j = 0; j < nPop.Count; j++)
@@ -200,14 +199,14 @@ namespace ZENRATOR.Operator
                             double cur = curAb.ObjectiveValues[i];
                             // When every value is equal the objective adds its full weight, which
                             // avoids dividing by zero.
-                            if (taget == 0)
+                            if (range == 0)
                             {
                                 curAb.Affinity += (curObjective.Weight * 1);
                                 continue;
                             }
                             // Cost objective: the lowest value scores 1. Example: max 10, min 2,
                             // value 4 gives (10-4)/8 = 0.75 before weighting.
-                            curAb.Affinity += curObjective.Weight * ((result.Maximum - cur) / (taget));
+                            curAb.Affinity += curObjective.Weight * ((result.Maximum - cur) / (range));
                         }
                     }
                     else
@@ -216,14 +215,14 @@ namespace ZENRATOR.Operator
                         {
                             Antibody curAb = nPop[j];
                             double cur = curAb.ObjectiveValues[i];
-                            if (taget == 0)
+                            if (range == 0)
                             {
                                 curAb.Affinity += (curObjective.Weight * 1);
                                 continue;
                             }
                             // Benefit objective: the highest value scores 1. Example: max 10, min
                             // 2, value 4 gives (4-2)/8 = 0.25.
-                            curAb.Affinity += curObjective.Weight * ((cur - result.Minimum) / (taget));
+                            curAb.Affinity += curObjective.Weight * ((cur - result.Minimum) / (range));
                         }
                     }
                 }
@@ -268,7 +267,7 @@ namespace ZENRATOR.Operator
 
                     string minValue = "0.01";//最小值
                     string maxValue = "1.0";//最大值
-                    System.Collections.Generic.List<string> domainValues = new System.Collections.Generic.List<string>();
+                    List<string> domainValues = new List<string>();
                     domainValues.Add(minValue);
                     domainValues.Add(maxValue);
                     MuPara.DomainValues = domainValues;
