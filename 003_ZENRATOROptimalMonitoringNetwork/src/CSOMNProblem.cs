@@ -381,9 +381,6 @@ namespace ZENRATOR.OptimalMonitoringNetwork
                 }
                 
                 //最短距离的平均值
-                int nTotalPntCount = nStationPnts.Count;
-                DataStatisticResult nMMSD = new DataStatisticResult("MMSD");
-
                 double nMeanOfDistance = 0;
                 // Every candidate site is scored, chosen or not, by its distance to the nearest
                 // station in the combined set. The objective is the mean over all candidates, so
@@ -392,7 +389,6 @@ namespace ZENRATOR.OptimalMonitoringNetwork
                 {
                     Point nTempPnt = (Point)m_CandidateStations.Features[i].BasicGeometry;
                     double nMinDistance = -1;
-                    int nIndex = 0;
                     //计算监测点i到其它最近的监测点距离
                     for (int j = 0; j < nStationPnts.Count; j++)
                     {
@@ -406,7 +402,6 @@ namespace ZENRATOR.OptimalMonitoringNetwork
                         if (nMinDistance<0 && nTempDistance>0)
                         {
                             nMinDistance = nTempDistance;
-                            nIndex = j;
                         }
                         else
                         {
@@ -415,7 +410,6 @@ namespace ZENRATOR.OptimalMonitoringNetwork
                                 if (nTempDistance < nMinDistance)
                                 {
                                     nMinDistance = nTempDistance;
-                                    nIndex = j;
                                 }
                             }
                         }
