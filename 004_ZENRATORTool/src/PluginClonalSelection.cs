@@ -24,7 +24,7 @@ namespace ZENRATOR.Tool
 
         object        m_Tag				= null;
         AiHost        m_Host			= null;
-        TaskStatus    m_TaksStatus		= TaskStatus.Free;
+        TaskStatus    m_TaskStatus		= TaskStatus.Free;
         AutoResetEvent m_ResetEvent = new AutoResetEvent(false);
         ZENRATORTrackCancel m_TrackCancel = new ZENRATORTrackCancel();
 
@@ -37,8 +37,6 @@ namespace ZENRATOR.Tool
         Series m_MinAffLine = null;
         Series m_MeanAffLine = null;
         Series m_StdDevAffLine = null;
-
-        AiAgorithmsHelper _CSAgorithmHelper = new AiAgorithmsHelper();
 
         #region Public Memberss
 
@@ -120,9 +118,7 @@ namespace ZENRATOR.Tool
         {
             get
             {
-                List<AiStepInfo> olist = new List<AiStepInfo>();
-
-                return olist;
+                return new List<AiStepInfo>();
             }
         }
 
@@ -310,8 +306,8 @@ namespace ZENRATOR.Tool
 
                 // The status is reset to Free and the shared reset event is attached before the
                 // run starts, so that the tracker begins each run from a known state.
-                this.m_TaksStatus = TaskStatus.Free;
-                this.m_TrackCancel.TaskStatus = this.m_TaksStatus;
+                this.m_TaskStatus = TaskStatus.Free;
+                this.m_TrackCancel.TaskStatus = this.m_TaskStatus;
                 this.m_TrackCancel.ResetEvent = this.m_ResetEvent;
 
                 string sMessage = "";
@@ -321,8 +317,8 @@ namespace ZENRATOR.Tool
 
                 try
                 {
-                    // The argument comes from pth.Start(bIsGeneration). If the cast fails, the run
-                    // falls back to non-generation mode, which is Running.
+                    // The argument is the run mode queued by StartISOTool. If the cast fails, the
+                    // run falls back to non-generation mode, which is Running.
                     bIsGeneration = (bool)nByGeneration;
                 }
                 catch
@@ -361,12 +357,7 @@ namespace ZENRATOR.Tool
                     return;
                 }
 
-                // This message is built but never written to the console.
-                sOut = System.DateTime.Now.ToLongTimeString() + " " + TextString.executing + "...";
-
-                DateTime startDate = DateTime.Now;
                 bool bSucess = nApp.Execute(ref sMessage);
-                DateTime endDate = DateTime.Now;
 
                 if (!bSucess)
                 {
@@ -396,12 +387,11 @@ namespace ZENRATOR.Tool
                 // run leaves the tracker free for the next start.
                 this.m_TrackCancel.TaskStatus = TaskStatus.Done;
 
-                string sOut1 = System.DateTime.Now.ToLongTimeString() + " finished! " ;
-                System.Console.WriteLine(sOut1);
+                System.Console.WriteLine(System.DateTime.Now.ToLongTimeString() + " finished! ");
             }
             catch (Exception ex)
             {
-                this.m_TaksStatus = TaskStatus.Free;
+                this.m_TaskStatus = TaskStatus.Free;
                 System.Console.WriteLine(System.DateTime.Now.ToLongTimeString() + " " + TextString.executefaild + ex.Message);
             }
             finally
@@ -419,7 +409,7 @@ namespace ZENRATOR.Tool
         /// Called once per generation on the worker thread. Any exception thrown while updating
         /// progress, graph or log is swallowed so that it cannot abort the optimisation.
         /// </summary>
-        void nApp_OnIterationCompleted(object serder, OnZENRATORIterationCompletedEventArgs e)
+        void nApp_OnIterationCompleted(object sender, OnZENRATORIterationCompletedEventArgs e)
         {
             try
             {
@@ -453,7 +443,7 @@ namespace ZENRATOR.Tool
             }));
         }
 
-        private delegate void PerformUIRfresh(OnZENRATORIterationCompletedEventArgs e);
+        private delegate void PerformUIRefresh(OnZENRATORIterationCompletedEventArgs e);
 
         private void PerformStep(OnZENRATORIterationCompletedEventArgs e)
         {
@@ -462,7 +452,7 @@ namespace ZENRATOR.Tool
             // delegate type, before it touches the control.
             if (this.m_Host.ProgressBar.ProgressBar.InvokeRequired == true)
             {
-                PerformUIRfresh p = new PerformUIRfresh(PerformStep);
+                PerformUIRefresh p = new PerformUIRefresh(PerformStep);
                 // Invoke is synchronous, so the worker waits until the UI has applied this
                 // generation. Updates therefore stay in generation order.
                 this.m_Host.ProgressBar.ProgressBar.Invoke(p, new object[] { e });
@@ -481,7 +471,7 @@ namespace ZENRATOR.Tool
         {
             if (this.m_Host.GraphControl.InvokeRequired == true)
             {
-                PerformUIRfresh p = new PerformUIRfresh(ShowGraph);
+                PerformUIRefresh p = new PerformUIRefresh(ShowGraph);
                 this.m_Host.GraphControl.Invoke(p, new object[] { e });
             }
             else
@@ -502,26 +492,6 @@ namespace ZENRATOR.Tool
                     // indexer throws and this generation's graph update is lost silently.
                     this.m_Host.GraphControl.Titles[0].Text = "Convergence";
 
-                    int r = this._CSAgorithmHelper.NextRandomNumber(0, 256);
-                    int g = this._CSAgorithmHelper.NextRandomNumber(0, 256);
-                    // Colour channels are derived so that r + g + b lands near 400, clamped into
-                    // 0..255. For example r = 200 and g = 250 give b = 0 (their sum exceeds 400),
-                    // while r = 50 and g = 60 give 290, clamped to 255.
-                    int b = 400 - r - g;
-                    if (r + g > 400)
-                    {
-                        b = 0;
-                    }
-
-                    if (b > 255)
-                    {
-                        b = 255;
-                    }
-
-                    // The computed colour is not assigned to the series, so the chart's own
-                    // palette decides the line colour.
-                    System.Drawing.Color bcolr = System.Drawing.Color.FromArgb(r, g, b);
-
                     m_MaxAffLine = this.m_Host.GraphControl.Series.Add("Max");
                     // The series is bound to a chart area named "Run Graph", and the host chart
                     // must already contain an area with that name. Axis titles are set on
@@ -538,21 +508,6 @@ namespace ZENRATOR.Tool
 
                 if (this.m_MinAffLine == null)
                 {
-                    int r = this._CSAgorithmHelper.NextRandomNumber(0, 256);
-                    int g = this._CSAgorithmHelper.NextRandomNumber(0, 256);
-                    int b = 400 - r - g;
-                    if (r + g > 400)
-                    {
-                        b = 0;
-                    }
-
-                    if (b > 255)
-                    {
-                        b = 255;
-                    }
-
-                    System.Drawing.Color bcolr = System.Drawing.Color.FromArgb(r, g, b);
-
                     this.m_MinAffLine = this.m_Host.GraphControl.Series.Add("Min");
                     this.m_MinAffLine.ChartArea = "Run Graph";
                     this.m_MinAffLine.BorderWidth = 2;
@@ -566,21 +521,6 @@ namespace ZENRATOR.Tool
 
                 if (this.m_MeanAffLine == null)
                 {
-                    int r = this._CSAgorithmHelper.NextRandomNumber(0, 256);
-                    int g = this._CSAgorithmHelper.NextRandomNumber(0, 256);
-                    int b = 400 - r - g;
-                    if (r + g > 400)
-                    {
-                        b = 0;
-                    }
-
-                    if (b > 255)
-                    {
-                        b = 255;
-                    }
-
-                    System.Drawing.Color bcolr = System.Drawing.Color.FromArgb(r, g, b);
-
                     this.m_MeanAffLine = this.m_Host.GraphControl.Series.Add("Mean");
                     this.m_MeanAffLine.ChartArea = "Run Graph";
                     this.m_MeanAffLine.BorderWidth = 2;
@@ -604,7 +544,7 @@ namespace ZENRATOR.Tool
 
                 if (writer.TextBox.InvokeRequired == true)
                 {
-                    PerformUIRfresh p = new PerformUIRfresh(Output);
+                    PerformUIRefresh p = new PerformUIRefresh(Output);
                     writer.TextBox.Invoke(p, new object[] { e });
                 }
                 else

@@ -8,7 +8,7 @@ namespace ZENRATOR.Tool
 {
     public class ZENRATORTrackCancel : ITrackCancel
     {
-        private TaskStatus m_TaksStatus = TaskStatus.Browse;
+        private TaskStatus m_TaskStatus = TaskStatus.Browse;
         public delegate void RefreshProgressBar();
         #region Private fields
 
@@ -48,17 +48,17 @@ namespace ZENRATOR.Tool
         /// </summary>
         public TaskStatus TaskStatus
         {
-            get { return m_TaksStatus; }
+            get { return m_TaskStatus; }
             set
             {
                 // Assigning the current value again does nothing, so no event fires, the host is
                 // not refreshed and the progress indicator is left as it is.
-                if (m_TaksStatus != value)
+                if (m_TaskStatus != value)
                 {                    
                     OnTaskStatusChangedEventArgs e = new OnTaskStatusChangedEventArgs();
-                    e.OldTaskStatus = m_TaksStatus;
-                    m_TaksStatus = value;
-                    e.NewTaskStatus = m_TaksStatus;
+                    e.OldTaskStatus = m_TaskStatus;
+                    m_TaskStatus = value;
+                    e.NewTaskStatus = m_TaskStatus;
 
                     //触发事件
                     OnTaskStatusChaned(this,e);
@@ -67,7 +67,7 @@ namespace ZENRATOR.Tool
                     // still reflects the old one.
                     m_Host.Refresh();
 
-                    switch (m_TaksStatus)
+                    switch (m_TaskStatus)
 	                {
                         case TaskStatus.Browse:
                         case TaskStatus.Completed:
@@ -96,7 +96,7 @@ namespace ZENRATOR.Tool
         {
             // Only Browse, Completed and Error hide the indicator and Continue shows it; Pause,
             // NextStep, ModifyParameter and Cancel leave it as it is.
-            switch (m_TaksStatus)
+            switch (m_TaskStatus)
             {
                 case TaskStatus.Browse:
                 case TaskStatus.Completed:
@@ -108,13 +108,13 @@ namespace ZENRATOR.Tool
                             // The cast assumes the progressor is an AIProgressBar; any other
                             // progressor throws here, the empty catch swallows it, and the
                             // indicator is simply not changed.
-                            AIProgressBar AIProgressBar = (AIProgressBar)m_Processor;
-                            if (AIProgressBar.ProgressBar.InvokeRequired)
+                            AIProgressBar progressBar = (AIProgressBar)m_Processor;
+                            if (progressBar.ProgressBar.InvokeRequired)
                             {
                                 // When called from a worker thread, the same method is re-run on
                                 // the interface thread, where it reads the status again, so it
                                 // acts on the status current at that moment.
-                                AIProgressBar.ProgressBar.Invoke(new RefreshProgressBar(OnRefreshProgressBar));
+                                progressBar.ProgressBar.Invoke(new RefreshProgressBar(OnRefreshProgressBar));
                             }
                             else
                             {
@@ -132,10 +132,10 @@ namespace ZENRATOR.Tool
                     {
                         try
                         {
-                            AIProgressBar AIProgressBar = (AIProgressBar)m_Processor;
-                            if (AIProgressBar.ProgressBar.InvokeRequired)
+                            AIProgressBar progressBar = (AIProgressBar)m_Processor;
+                            if (progressBar.ProgressBar.InvokeRequired)
                             {
-                                AIProgressBar.ProgressBar.Invoke(new RefreshProgressBar(OnRefreshProgressBar));
+                                progressBar.ProgressBar.Invoke(new RefreshProgressBar(OnRefreshProgressBar));
                             }
                             else
                             {
@@ -226,7 +226,7 @@ namespace ZENRATOR.Tool
             }
             // The field is written directly, so going back to Browse here raises no
             // TaskStatusChaned event and does not refresh the host.
-            m_TaksStatus = TaskStatus.Browse;
+            m_TaskStatus = TaskStatus.Browse;
         }
 
         /// <summary>

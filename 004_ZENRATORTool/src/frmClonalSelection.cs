@@ -16,20 +16,20 @@ namespace ZENRATOR.Tool
         #region properties
 
         private CSAlgorithmSettings m_Settings;
-        private Tool.Steps.CSStep1 m_Step1 = new Tool.Steps.CSStep1();
-        private Tool.Steps.CSStep2 m_Step2 = new Tool.Steps.CSStep2();
-        private Tool.Steps.CSStep3 m_Step3 = new Tool.Steps.CSStep3();
-        private Tool.Steps.CSStep4 m_Step4 = new Tool.Steps.CSStep4();
-        private Tool.Steps.CSStep5 m_Step5 = new Tool.Steps.CSStep5();
-        private Tool.Steps.CSStep6 m_Step6 = new Tool.Steps.CSStep6();
-        private Tool.Steps.CSStep7 m_Step7 = new Tool.Steps.CSStep7();
-        private Tool.Steps.CSStepMO m_StepMO = new Tool.Steps.CSStepMO();
+        private CSStep1 m_Step1 = new CSStep1();
+        private CSStep2 m_Step2 = new CSStep2();
+        private CSStep3 m_Step3 = new CSStep3();
+        private CSStep4 m_Step4 = new CSStep4();
+        private CSStep5 m_Step5 = new CSStep5();
+        private CSStep6 m_Step6 = new CSStep6();
+        private CSStep7 m_Step7 = new CSStep7();
+        private CSStepMO m_StepMO = new CSStepMO();
 
         /// <summary>
         /// The order matters: index 0 must be Step1, since the refresh loops skip index 0 and the
         /// load handler shows index 0 first.
         /// </summary>
-        private List<Tool.Steps.CSStepBase> m_StepControls = new List<Tool.Steps.CSStepBase>();
+        private List<CSStepBase> m_StepControls = new List<CSStepBase>();
         private IOptimizationProblem m_CurProblem = null;
         private AiHost m_Host = null;
         private bool m_ExecutedByGeneration = false;
@@ -397,7 +397,7 @@ namespace ZENRATOR.Tool
                 lblCurStepName.Text = slider1.Tabs[slider1.Selected];
                 panelSteps.Controls.Clear();
 
-                Tool.Steps.CSStepBase pStep = null;
+                CSStepBase pStep = null;
 
                 // Seven tabs means a single-objective layout. With eight tabs the multi-objective
                 // step sits at index 3, and every later step moves up by one index. Both switches

@@ -362,7 +362,6 @@ namespace ZENRATOR.Tool.Steps
                 string tmstr = nLibarary + "." + nClass;
                 foreach (DictionaryEntry de in nOperators)
                 {
-                    IOperator operatorInfo = (IOperator)de.Value;
                     if (de.Key.ToString() == tmstr)
                     {
                         rtnV = tmidx;
@@ -417,36 +416,36 @@ namespace ZENRATOR.Tool.Steps
                         this.btnDelete.Enabled = true;
                     }
 
-                    Hashtable _Operators = new Hashtable();
+                    Hashtable operators = new Hashtable();
                     switch (step.OperatorType)
                     {
                         case OperatorType.Selection:
-                            _Operators = m_SelectionOperators;
+                            operators = m_SelectionOperators;
                             break;
                         case OperatorType.Cloning:
-                            _Operators = m_CloneOperators;
+                            operators = m_CloneOperators;
                             break;
                         case OperatorType.Mutation:
-                            _Operators = m_MutationOperators;
+                            operators = m_MutationOperators;
                             break;
                         case OperatorType.Evaluation:
-                            _Operators = m_EvaluationOperators;
+                            operators = m_EvaluationOperators;
                             break;
                         case OperatorType.ReSelection:
-                            _Operators = m_ReSelectOperators;
+                            operators = m_ReSelectOperators;
                             break;
                         case OperatorType.PopulationRegeneration:
-                            _Operators = m_PopulationRegenerationOperators;
+                            operators = m_PopulationRegenerationOperators;
                             break;
                         case OperatorType.Custom:
-                            _Operators = m_CustomOperators;
+                            operators = m_CustomOperators;
                             break;
                     }
 
                     // The plugin operators must be added before the problem operators. Both the
                     // index mapping in cmbClassName_SelectedIndexChanged and the offset below
                     // depend on this order.
-                    foreach (DictionaryEntry DE in _Operators)
+                    foreach (DictionaryEntry DE in operators)
                     {
                         IOperator fRegInfo = (IOperator)DE.Value;
                         this.cmbClassName.Items.Add(fRegInfo.Caption);
@@ -460,31 +459,31 @@ namespace ZENRATOR.Tool.Steps
 
                     #region FindOperator
                     // A step just added has no operator yet and falls back below.
-                    int _MethodIndex = Find_OperatorIndex(_Operators, step.OperatorInfo?.Library, step.OperatorInfo?.Name);
-                    if (_MethodIndex > -1)
+                    int operatorIndex = Find_OperatorIndex(operators, step.OperatorInfo?.Library, step.OperatorInfo?.Name);
+                    if (operatorIndex > -1)
                     {
                         // Setting SelectedIndex raises cmbClassName_SelectedIndexChanged, which
                         // fills the function list and shows the parameters for this step.
-                        this.cmbClassName.SelectedIndex = _MethodIndex;
+                        this.cmbClassName.SelectedIndex = operatorIndex;
                     }
                     else
                     {
-                        _MethodIndex = Find_OperatorIndex(m_CurLoadedProblemOperators, step.OperatorInfo?.Library, step.OperatorInfo?.Name);
-                        if (_MethodIndex > -1)
+                        operatorIndex = Find_OperatorIndex(m_CurLoadedProblemOperators, step.OperatorInfo?.Library, step.OperatorInfo?.Name);
+                        if (operatorIndex > -1)
                         {
                             // The class combo lists the plugin operators first and the problem's
                             // own operators after them, so a problem operator's combo index is its
                             // position in the problem table plus the plugin count. For example,
                             // with 3 plugin operators, the problem operator at position 1 sits at
                             // combo index 4.
-                            this.cmbClassName.SelectedIndex = _Operators.Count + _MethodIndex;
+                            this.cmbClassName.SelectedIndex = operators.Count + operatorIndex;
                         }
                         else
                         {
                             // When the saved operator is in neither list, the step falls back to
                             // the first plugin operator of its type, shown as chosen. That is null
                             // if no plugin of the type was loaded.
-                            step.OperatorInfo = Get_Operator(_Operators, 0);
+                            step.OperatorInfo = Get_Operator(operators, 0);
                             if (step.OperatorInfo != null)
                             {
                                 this.cmbClassName.SelectedIndex = 0;
@@ -529,7 +528,7 @@ namespace ZENRATOR.Tool.Steps
         private void btnUp_Click(object sender, EventArgs e)
         {
             AiStepInfo step = (AiStepInfo)this.lstSteps.SelectedNode.Tag;
-            int _index = this.lstSteps.SelectedNode.Index;
+            int index = this.lstSteps.SelectedNode.Index;
             if (step.OperatorType == OperatorType.Custom)
             {
                 System.Windows.Forms.TreeNode upNode = this.lstSteps.SelectedNode.PrevNode;
@@ -548,8 +547,8 @@ namespace ZENRATOR.Tool.Steps
                         this.lstSteps.SelectedNode = upNode;
                         // The list is swapped at the same positions as the tree nodes, which
                         // assumes OperateSteps index i matches tree node i.
-                        this.AlgorithmSettings.OperateSteps[_index] = upStep;
-                        this.AlgorithmSettings.OperateSteps[_index - 1] = step;
+                        this.AlgorithmSettings.OperateSteps[index] = upStep;
+                        this.AlgorithmSettings.OperateSteps[index - 1] = step;
                     }
                 }
                 ResetOperatorOrders();
@@ -559,7 +558,7 @@ namespace ZENRATOR.Tool.Steps
         private void btnDown_Click(object sender, EventArgs e)
         {
             AiStepInfo step = (AiStepInfo)this.lstSteps.SelectedNode.Tag;
-            int _index = this.lstSteps.SelectedNode.Index;
+            int index = this.lstSteps.SelectedNode.Index;
             if (step.OperatorType == OperatorType.Custom)
             {
                 System.Windows.Forms.TreeNode downNode = this.lstSteps.SelectedNode.NextNode;
@@ -574,8 +573,8 @@ namespace ZENRATOR.Tool.Steps
                     this.lstSteps.SelectedNode = downNode;
                     // Moving down has no type check, so a custom step can move past the last
                     // default step.
-                    this.AlgorithmSettings.OperateSteps[_index] = upStep;
-                    this.AlgorithmSettings.OperateSteps[_index + 1] = step;
+                    this.AlgorithmSettings.OperateSteps[index] = upStep;
+                    this.AlgorithmSettings.OperateSteps[index + 1] = step;
                 }
             }
             ResetOperatorOrders();
@@ -629,19 +628,19 @@ namespace ZENRATOR.Tool.Steps
         /// </summary>
         private AI.Core.AiParameterProperty.AiOperatorParameters GenerateParametersProperty(Hashtable nParameters, int nParaType)
         {
-            string _type = TextString.OperatorParameters;
+            string category = TextString.OperatorParameters;
             if (nParaType == 1)
             {
-                _type = TextString.FunctionParameters;
+                category = TextString.FunctionParameters;
             }
-            AI.Core.AiParameterProperty.AiOperatorParameters _Parameters = new AI.Core.AiParameterProperty.AiOperatorParameters();
+            AI.Core.AiParameterProperty.AiOperatorParameters parameters = new AI.Core.AiParameterProperty.AiOperatorParameters();
             foreach (DictionaryEntry DE in nParameters)
             {
-                AiParameter apara = (AiParameter)DE.Value;
-                AI.Core.AiParameterProperty.AiParameterProperty pp = new AI.Core.AiParameterProperty.AiParameterProperty(apara, _type);
-                _Parameters.Add(pp);
+                AiParameter parameter = (AiParameter)DE.Value;
+                AI.Core.AiParameterProperty.AiParameterProperty property = new AI.Core.AiParameterProperty.AiParameterProperty(parameter, category);
+                parameters.Add(property);
             }
-            return _Parameters;
+            return parameters;
         }
 
         private void cmbClassName_SelectedIndexChanged(object sender, EventArgs e)
@@ -832,8 +831,8 @@ namespace ZENRATOR.Tool.Steps
                         }
                     }
 
-                    AI.Core.AiParameterProperty.AiOperatorParameters _Parameters = GenerateParametersProperty(tmDH, 0);
-                    this.gridParameters.SelectedObject = _Parameters;
+                    AI.Core.AiParameterProperty.AiOperatorParameters parameters = GenerateParametersProperty(tmDH, 0);
+                    this.gridParameters.SelectedObject = parameters;
                     this.tabMain.SelectedTab = tabOperatorParas;
                 }
             }
@@ -870,8 +869,8 @@ namespace ZENRATOR.Tool.Steps
                         if (tmAiFuntionInfo != null)
                         {
                             tmIOperator.CustomAntibodyOperator = tmAiFuntionInfo;
-                            AI.Core.AiParameterProperty.AiOperatorParameters _Parameters = GenerateParametersProperty(tmAiFuntionInfo.Parameters, 1);
-                            this.gridAntibodyParas.SelectedObject = _Parameters;
+                            AI.Core.AiParameterProperty.AiOperatorParameters parameters = GenerateParametersProperty(tmAiFuntionInfo.Parameters, 1);
+                            this.gridAntibodyParas.SelectedObject = parameters;
                             this.tabMain.SelectedTab = tabAntibodyParas;
                         }
                     }

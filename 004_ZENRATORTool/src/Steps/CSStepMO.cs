@@ -194,8 +194,7 @@ namespace ZENRATOR.Tool.Steps
                 {
                     AiFuntionInfo finfo = (AiFuntionInfo)this.twFunction.SelectedNode.Tag;
                     // Type 0 files these parameters under the operator-parameters category.
-                    AiOperatorParameters pa = GenerateParametersProperty(finfo.Parameters, 0);
-                    this.gridParameters.SelectedObject = pa;
+                    this.gridParameters.SelectedObject = GenerateParametersProperty(finfo.Parameters, 0);
                     this.txtFunctionDes.Text = finfo.Description;
                     // Relies on twClass_AfterSelect having set the processor. With none set this
                     // throws, and the catch leaves the grid filled but the method name unset.
@@ -218,14 +217,14 @@ namespace ZENRATOR.Tool.Steps
             String strCategory = TextString.OperatorParameters;
             if (nParaType == 1)
                 strCategory = TextString.FunctionParameters;
-            AiOperatorParameters ass = new AiOperatorParameters();
+            AiOperatorParameters parameters = new AiOperatorParameters();
             foreach (DictionaryEntry de in nParameters)
             {
-                AiParameter op = (AiParameter)de.Value;
-                AiParameterProperty ak = new AiParameterProperty(op, strCategory);
-                ass.Add(ak);
+                AiParameter parameter = (AiParameter)de.Value;
+                AiParameterProperty property = new AiParameterProperty(parameter, strCategory);
+                parameters.Add(property);
             }
-            return ass;
+            return parameters;
         }
 
         /// <summary>

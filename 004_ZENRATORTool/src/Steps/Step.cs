@@ -531,7 +531,7 @@ namespace ZENRATOR.Tool.Steps
             try
             {
                 DirectoryInfo thedir = new DirectoryInfo(nProblemsFolderName);
-                FileInfo[] dlls = (FileInfo[])thedir.GetFiles("*.dll");
+                FileInfo[] dlls = thedir.GetFiles("*.dll");
                 for (int i = 0; i < dlls.Length; i++)
                 {
                     // A DLL that cannot be loaded is skipped so the remaining files are still
