@@ -84,8 +84,8 @@ namespace ZENRATOR.TSPProblem
             {
                 // Unboxing needs a boxed int exactly; a long or short value throws and the gene is
                 // not added, returning false.
-                int GeneVAlue = (int)nGeneValue;
-                this.m_Data.Add(GeneVAlue);
+                int geneValue = (int)nGeneValue;
+                this.m_Data.Add(geneValue);
                 return true;
             }
             catch 
@@ -101,13 +101,13 @@ namespace ZENRATOR.TSPProblem
         {
             try
             {
-                int GeneVAlue = (int)nGeneValue;
+                int geneValue = (int)nGeneValue;
                 // Only an existing position is overwritten; this never grows the list, so use
                 // AddGene to append.
                 if (nPos > -1 && nPos < this.m_Data.Count)
 
                 {
-                    this.m_Data[nPos] = GeneVAlue;
+                    this.m_Data[nPos] = geneValue;
                     return true;
                 }
                 MessageBox.Show("OK");
@@ -131,8 +131,7 @@ namespace ZENRATOR.TSPProblem
                 // must allow for both.
                 if (nPos > -1 && nPos < m_Data.Count)
                 {
-                    object obj = m_Data[nPos];
-                    return obj;
+                    return m_Data[nPos];
                 }
                 else
                 {

@@ -404,9 +404,6 @@ namespace ZENRATOR.TSPProblem
             nAGenes1.Add(tCurCity1);
             nAGenes2.Add(tCurCity2);
 
-            double ANewLength1 = 0;
-            double ANewLength2 = 0;
-            
             //从上一个城市到下一个城市，比较其下一个城市的距离！
             for (int i = 0; i < nCityNum - 1; i++)
             {
@@ -431,24 +428,22 @@ namespace ZENRATOR.TSPProblem
                 {
                     nAGenes1.Add(ttNextCity11);
                     tCurCity1 = ttNextCity11;
-                    ANewLength1 += dis1;
                 }
                 else
                 {
                     nAGenes1.Add(ttNextCity12);
                     tCurCity1 = ttNextCity12;
-                    ANewLength1 += dis2;
                 }
 
                 // The same walk using predecessors, on separate copies so the two children's walks
                 // do not disturb each other.
                 int ttPCity21 = FindNextCity(NCalbGenes1, tCurCity2,true);
-                int ttPCiyt22 = FindNextCity(NCalbGenes2, tCurCity2,true);
+                int ttPCity22 = FindNextCity(NCalbGenes2, tCurCity2,true);
                 NCalbGenes1.Remove(tCurCity2);
                 NCalbGenes2.Remove(tCurCity2);
                 CityInfo Cci2 = (CityInfo)m_CitysInfo[tCurCity2];
                 CityInfo Ctpi2 = (CityInfo)m_CitysInfo[ttPCity21];
-                CityInfo Ctpi2B = (CityInfo)m_CitysInfo[ttPCiyt22];
+                CityInfo Ctpi2B = (CityInfo)m_CitysInfo[ttPCity22];
                 double dis_pre1 = Cci2.CalDis(Ctpi2);
                 double dis_pre2 = Cci2.CalDis(Ctpi2B);
                 //个体A2侧城市赋值
@@ -456,13 +451,11 @@ namespace ZENRATOR.TSPProblem
                 {
                     nAGenes2.Add(ttPCity21);
                     tCurCity2 = ttPCity21;
-                    ANewLength2 += dis_pre1;
                 }
                 else
                 {
-                    nAGenes2.Add(ttPCiyt22);
-                    tCurCity2 = ttPCiyt22;
-                    ANewLength2 += dis_pre2;
+                    nAGenes2.Add(ttPCity22);
+                    tCurCity2 = ttPCity22;
                 }
             }
             Antibody1.Genes = nAGenes1;
@@ -517,8 +510,8 @@ namespace ZENRATOR.TSPProblem
                 {
                     return false;
                 }
-                ShapefileDataProvider tPolylineFeatureSet = new ShapefileDataProvider();
-                IFeatureSet tTSPRouteLine = (IFeatureSet)tPolylineFeatureSet.Open(m_PathFile);
+                ShapefileDataProvider tShapeProvider = new ShapefileDataProvider();
+                IFeatureSet tTSPRouteLine = tShapeProvider.Open(m_PathFile);
                 List<int> tTSPTour = (List<int>)BestAntibody[0].Genes;
                 if (tTSPTour != null)
                 {
@@ -579,19 +572,19 @@ namespace ZENRATOR.TSPProblem
             // exception returns false.
             try
             {
-                DotSpatial.Data.IFeatureSet tPolylineFeatureSet = null;
+                IFeatureSet tPolylineFeatureSet = null;
                 if (m_PathFile.Trim() != "" && File.Exists(m_PathFile))
                 {
                     ShapefileDataProvider tShapeProvider = new ShapefileDataProvider();
-                    IFeatureSet pPointFeatureSet = tShapeProvider.Open(m_PathFile);
+                    IFeatureSet pPathFeatureSet = tShapeProvider.Open(m_PathFile);
                     bool tNeedrebuild = false;
-                    if (pPointFeatureSet.FeatureType != FeatureType.Line)
+                    if (pPathFeatureSet.FeatureType != FeatureType.Line)
                     {
                         tNeedrebuild = true;
                     }
                     else
                     {
-                        if (!pPointFeatureSet.DataTable.Columns.Contains("FromCity") || !pPointFeatureSet.DataTable.Columns.Contains("ToCity"))
+                        if (!pPathFeatureSet.DataTable.Columns.Contains("FromCity") || !pPathFeatureSet.DataTable.Columns.Contains("ToCity"))
                         {
                             tNeedrebuild = true;
                         }
@@ -601,7 +594,7 @@ namespace ZENRATOR.TSPProblem
                         //删除
                         try
                         {
-                            pPointFeatureSet.Close();
+                            pPathFeatureSet.Close();
                             File.Delete(m_PathFile);
                             tPolylineFeatureSet = new FeatureSet(FeatureType.Line);
                             tPolylineFeatureSet.DataTable.Columns.Add("FromCity", typeof(string));
@@ -616,7 +609,7 @@ namespace ZENRATOR.TSPProblem
                     }
                     else
                     {
-                        tPolylineFeatureSet = pPointFeatureSet;
+                        tPolylineFeatureSet = pPathFeatureSet;
                         // Index mode is turned off before features are removed through the
                         // Features list.
                         tPolylineFeatureSet.IndexMode = false;

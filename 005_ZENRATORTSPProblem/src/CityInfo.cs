@@ -22,8 +22,7 @@ namespace ZENRATOR.TSPProblem
         /// </summary>
         public double CalDis(CityInfo nCity)//计算距离
         {
-            double distance=0;
-            distance = Math.Sqrt((nCity.X-X)*(nCity.X-X) + (nCity.Y-Y)*(nCity.Y-Y));
+            double distance = Math.Sqrt((nCity.X-X)*(nCity.X-X) + (nCity.Y-Y)*(nCity.Y-Y));
             return distance;
         }
     }

@@ -94,7 +94,7 @@ namespace ZENRATOR.TSPProblem
             this.Controls.Add(this.groupBox2);
             this.Controls.Add(this.groupBox1);
             this.Name = "TSPOutputConfigUI";
-            this.Load += new EventHandler(this.CustomEncodeUI_Load);
+            this.Load += new EventHandler(this.TSPOutputConfigUI_Load);
             this.groupBox1.ResumeLayout(false);
             this.groupBox1.PerformLayout();
             this.groupBox2.ResumeLayout(false);
@@ -169,7 +169,7 @@ namespace ZENRATOR.TSPProblem
                 }
             }
         }
-        private void CustomEncodeUI_Load(object sender, EventArgs e)
+        private void TSPOutputConfigUI_Load(object sender, EventArgs e)
         {
             this.txtMemo.Text = TextString.OutputDes;
         }
