@@ -106,12 +106,9 @@ namespace ZENRATOR.Tool
                 // The cached problem is what ValidateConfigure checks, so this method must run
                 // after any change to the settings' problem.
                 m_CurProblem = m_Settings.SpatialOptimizationProblem;
-                bool bHadValidProblem = true;
 
                 if (m_CurProblem == null)
                 {
-                    bHadValidProblem = false;
-
                     // The tabs are rebuilt only when the multi-objective tab is present, so the
                     // slider is not reset on every refresh.
                     if (slider1.Tabs.Contains(TextString.MultiObjectives))
