@@ -7,9 +7,9 @@ Public Class AiAgorithmsHelper
   Private m_Random As Random = New Random
   Public Sub New()
     Dim id As Integer = System.Threading.Thread.CurrentThread.ManagedThreadId
-    Dim t As Integer = CInt(DateTime.Now.Ticks Mod 100000)
-    Dim seedint As Integer = t * id + id + t \ id
-    m_Random = New Random(seedint)
+    Dim ticks As Integer = CInt(DateTime.Now.Ticks Mod 100000)
+    Dim seed As Integer = ticks * id + id + ticks \ id
+    m_Random = New Random(seed)
   End Sub
   ''' <summary>
   ''' Uniform value from start up to, but not including, end.

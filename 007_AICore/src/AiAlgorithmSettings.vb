@@ -184,14 +184,11 @@ Public MustInherit Class AiAlgorithmSettings
     Private Function ReadSettings(nConfigRootNode As XmlElement, ByRef nErrorStr As String) As Boolean
         Try
             With nConfigRootNode
-                If .GetAttribute("ShowStepsLog") <> "true" Then
-                End If
-
                 Dim nProbleDefNode As XmlElement = .SelectSingleNode("ProblemDef")
-                Dim nAlogorithmDefNode As XmlElement = .SelectSingleNode("AlgorithmDef")
+                Dim nAlgorithmDefNode As XmlElement = .SelectSingleNode("AlgorithmDef")
                 Dim nParametersNode As XmlElement = .SelectSingleNode("Parameters")
 
-                If nProbleDefNode Is Nothing OrElse nAlogorithmDefNode Is Nothing OrElse nParametersNode Is Nothing Then
+                If nProbleDefNode Is Nothing OrElse nAlgorithmDefNode Is Nothing OrElse nParametersNode Is Nothing Then
                     nErrorStr = TextString.ErrorCfgFile
                     Return False
                 End If
@@ -201,7 +198,7 @@ Public MustInherit Class AiAlgorithmSettings
                     Return False
                 End If
 
-                nValue = ReadAlgorithmStepsInfo(nAlogorithmDefNode, nErrorStr)
+                nValue = ReadAlgorithmStepsInfo(nAlgorithmDefNode, nErrorStr)
                 If Not nValue Then
                     Return False
                 End If
@@ -256,14 +253,14 @@ Public MustInherit Class AiAlgorithmSettings
                 End If
             End If
 
-            Dim nEncodeIgonedParaNode As XmlElement = nProbleDefNode.SelectSingleNode("./Encode")
-            Dim nEvaluationIgnoredParaNode As XmlElement = nProbleDefNode.SelectSingleNode("./EvaluationFunction")
-            Dim nOutputIgnoredParaNode As XmlElement = nProbleDefNode.SelectSingleNode("./Output")
+            Dim nEncodeNode As XmlElement = nProbleDefNode.SelectSingleNode("./Encode")
+            Dim nEvaluationNode As XmlElement = nProbleDefNode.SelectSingleNode("./EvaluationFunction")
+            Dim nOutputNode As XmlElement = nProbleDefNode.SelectSingleNode("./Output")
             Dim nOptimizationOperatorsNode As XmlElement = nProbleDefNode.SelectSingleNode("./Operators")
 
             ' All four children are required, even when the problem defines no custom
             ' operators.
-            If nEncodeIgonedParaNode Is Nothing OrElse nEvaluationIgnoredParaNode Is Nothing OrElse nOutputIgnoredParaNode Is Nothing OrElse nOptimizationOperatorsNode Is Nothing Then
+            If nEncodeNode Is Nothing OrElse nEvaluationNode Is Nothing OrElse nOutputNode Is Nothing OrElse nOptimizationOperatorsNode Is Nothing Then
                 nErrorStr &= TextString.ErrorCfgFile
                 Return False
 
@@ -271,17 +268,17 @@ Public MustInherit Class AiAlgorithmSettings
 
             ' Encode, evaluation and output sections are read in that order. A failure stops
             ' before the later ones and leaves the problem partly configured.
-            Dim nValue As Boolean = Me.m_Problem.ReadEncodeParameters(nEncodeIgonedParaNode, nErrorStr)
+            Dim nValue As Boolean = Me.m_Problem.ReadEncodeParameters(nEncodeNode, nErrorStr)
             If Not nValue Then
                 Return False
             End If
 
-            nValue = Me.m_Problem.ReadEvaluationParameters(nEvaluationIgnoredParaNode, nErrorStr)
+            nValue = Me.m_Problem.ReadEvaluationParameters(nEvaluationNode, nErrorStr)
             If Not nValue Then
                 Return False
             End If
 
-            nValue = Me.m_Problem.ReadOutputParameters(nOutputIgnoredParaNode, nErrorStr)
+            nValue = Me.m_Problem.ReadOutputParameters(nOutputNode, nErrorStr)
             If Not nValue Then
                 Return False
             End If
@@ -315,8 +312,7 @@ Public MustInherit Class AiAlgorithmSettings
                 Return True
             End If
 
-            Dim OpsRootNode As XmlElement = nOptimizationOperatorsNode
-            If OpsRootNode Is Nothing Then
+            If nOptimizationOperatorsNode Is Nothing Then
                 Return True
             End If
 
@@ -324,7 +320,7 @@ Public MustInherit Class AiAlgorithmSettings
 
             ' Every child of Operators must be an element. A comment or text node fails the
             ' cast, and the Catch reports it.
-            Dim nNodeElement As XmlElement = OpsRootNode.FirstChild
+            Dim nNodeElement As XmlElement = nOptimizationOperatorsNode.FirstChild
             ' At most 50 children are examined. In a file with 60 operator elements, the last
             ' 10 are never read.
             While Not nNodeElement Is Nothing AndAlso nNodeCount < 50
@@ -359,7 +355,7 @@ Public MustInherit Class AiAlgorithmSettings
                     Dim strValue As String = nParameterNode.GetAttribute("value")
                     ' TryParse uses the current culture's number format, so the decimal
                     ' separator in the file must match that culture.
-                    Select Case DirectCast(nParameterObj.Type, ParameterType)
+                    Select Case nParameterObj.Type
                         Case ParameterType.enumInt
                             Dim valueInt As Integer = 0
                             If Integer.TryParse(strValue, valueInt) Then
@@ -399,7 +395,7 @@ Public MustInherit Class AiAlgorithmSettings
 NextNode:
                 ' Stops after the last child instead of relying on NextSibling returning
                 ' Nothing.
-                If nNodeElement Is OpsRootNode.LastChild Then
+                If nNodeElement Is nOptimizationOperatorsNode.LastChild Then
                     Exit While
                 End If
                 nNodeElement = nNodeElement.NextSibling
@@ -478,11 +474,7 @@ NextNode:
             End If
 
             '  Read setting for this SO problem, including problem , evaluation function, encode methods etc.
-            Dim nValue As Boolean = ReadSettings(nCfgRootNode, nErrorStr)
-            If Not nValue Then
-            End If
-
-            Return nValue
+            Return ReadSettings(nCfgRootNode, nErrorStr)
         Catch ex As Exception
             nErrorStr = TextString.ErrorCfgFile & ex.Message
             Return False

@@ -86,8 +86,8 @@ Public Class AiSOToolsTree
                     For Each t As Type In types
                         Try
                             ' Is the ISOTool Interface defined? 
-                            Dim xt As Type = t.GetInterface("ISOTool")
-                            If xt Is Nothing Then Continue For
+                            Dim toolInterface As Type = t.GetInterface("ISOTool")
+                            If toolInterface Is Nothing Then Continue For
                             ' Create the instance of the ISOTool 
                             Dim SOTool As ISOTool = CType(Activator.CreateInstance(t), ISOTool)
                             If SOTool Is Nothing Then Continue For

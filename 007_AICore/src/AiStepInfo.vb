@@ -103,15 +103,13 @@ Public Class AiStepInfo
         ' exception from the operator is swallowed and also returns False.
         Try
             Dim bFinish As Boolean = False
-            Dim populationTmp As Population = nOperatePopulation
-            If populationTmp Is Nothing Then
+            If nOperatePopulation Is Nothing Then
                 Return False
             End If
             If m_OperateMethod Is Nothing Then
                 Return False
             End If
             bFinish = m_OperateMethod.Execute(nOperatePopulation, nErrorStr, Me.m_CurOperateFunctionName)
-            Dim strExecuteTime As String = Now.ToLongTimeString
             Return bFinish
         Catch
             Return False
