@@ -71,9 +71,9 @@ Public MustInherit Class Population
     ''' </summary>
     Public Function NextGeneration() As Boolean
         For i As Integer = 0 To m_OperateSteps.Count - 1
-            Dim Ap As AiStepInfo = m_OperateSteps(i)
+            Dim stepInfo As AiStepInfo = m_OperateSteps(i)
             Dim strErr As String = ""
-            If Ap.Execute(Me, strErr) <> True Then
+            If stepInfo.Execute(Me, strErr) <> True Then
                 Return False
             End If
         Next
